@@ -2,7 +2,7 @@ Option Strict Off
 Option Explicit On
 Imports System.IO
 Imports System.Runtime.InteropServices
-Imports ICSharpCode.SharpZipLib.Checksums
+Imports ICSharpCode.SharpZipLib.Checksum
 Imports System.Net.Sockets
 Imports InTheHand.Net.Bluetooth
 Imports InTheHand.Net.Sockets
@@ -564,7 +564,7 @@ L4:
                         length)
                     ' Adler32 of one zero byte gives a = 1 + 0 = 1 and b = 0 + 1 = 1, so Value = 1
                     ' * 65536 + 1 = 65537.
-                    checksum.Update(data, 0, length)
+                    checksum.Update(New ArraySegment(Of Byte)(data, 0, length))
                     writer.Write(checksum.Value)
                     writer.Flush()
 
@@ -645,7 +645,7 @@ L4:
                                 buffer,
                                 0,
                                 read)
-                            checksum.Update(buffer, 0, read)
+                            checksum.Update(New ArraySegment(Of Byte)(buffer, 0, read))
                             sent += read
                         End While
                         writer.Write(checksum.Value)
@@ -1359,7 +1359,7 @@ L1:
     Private Function Android_Outlet_File_Exists(ByRef path_name As String, ByRef file_name As String) As Boolean
         Dim outlets() As String
         Dim correct_outlet As Boolean
-        outlets = ftp_dir(path_name)
+        outlets = ftp_dir(path_name, True)
 
         If outlets Is Nothing Then
             Return False
@@ -1382,7 +1382,7 @@ L1:
     Private Function Android_Outlet_Folder_Exists(ByRef folder_name As String) As Boolean
         Dim outlets() As String
         Dim correct_outlet As Boolean
-        outlets = ftp_dir(folder_name)
+        outlets = ftp_dir(folder_name, True)
 
         If outlets Is Nothing Then
             Return False
@@ -1594,7 +1594,7 @@ L1:
                                 Dim read_size As Long = dataLength - received
                                 Dim number_read As Integer = networkStream.Read(data, 0, Math.Min(data.Length, CInt(read_size)))
                                 writer.Write(data, 0, number_read)
-                                checksum.Update(data, 0, number_read)
+                                checksum.Update(New ArraySegment(Of Byte)(data, 0, number_read))
                                 received += number_read
                             End While
                         End Using
@@ -1605,7 +1605,7 @@ L1:
                         While received < dataLength
                             Dim read_size As Long = dataLength - received
                             Dim number_read As Integer = networkStream.Read(data, 0, Math.Min(data.Length, CInt(read_size)))
-                            checksum.Update(data, 0, number_read)
+                            checksum.Update(New ArraySegment(Of Byte)(data, 0, number_read))
                             received += number_read
                         End While
                     End If
@@ -1860,7 +1860,6 @@ L1:
         If BluetoothComboBox.Items.Count < 2 Then
             BluetoothComboBox.Visible = False
             ButtonConnect.Visible = False
-            BluetoothComboBox.SelectedItem = 0
         Else
             BluetoothComboBox.Visible = True
             ButtonConnect.Visible = True

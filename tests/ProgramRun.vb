@@ -1,0 +1,213 @@
+Imports System.Reflection
+Imports System.Runtime.InteropServices
+Imports System.Threading
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' Starts the program in the test process the way its own start does (My.Application with the
+''' main window's default instance) on a thread of its own, with a command line, a working folder
+''' that holds the C:\Stocks8 files, a home folder and a Bluetooth air folder of its own. A timer
+''' on that thread answers the message and input boxes the program shows and records their texts.
+''' </summary>
+Friend NotInheritable Class ProgramRun
+    Implements IDisposable
+
+    <DllImport("__Internal")>
+    Private Shared Function mono_runtime_set_main_args(ByVal argc As Integer, ByVal argv As String()) As Integer
+    End Function
+
+    Public ReadOnly Folder As String
+    Public ReadOnly Home As String
+    Public Form As Main_Renamed
+    Private ReadOnly dialogs As New List(Of String)
+    Private ReadOnly answers As New Queue(Of Object)
+    Private ReadOnly handhelds As New List(Of Process)
+    Private ReadOnly shown As New ManualResetEventSlim()
+    Private ui As Thread
+
+    Public Sub New()
+        Folder = Path.Combine(Path.GetTempPath(), "stockmate-test-" & Guid.NewGuid().ToString("N"))
+        Home = Folder & "/home/"
+        Directory.CreateDirectory(Home)
+        Directory.CreateDirectory(Folder & "/air")
+        Environment.CurrentDirectory = Folder
+        Environment.SetEnvironmentVariable("STOCKMATE_BLUETOOTH", Folder & "/air")
+    End Sub
+
+    ''' <summary>Starts the program with these arguments and waits until its start is done.</summary>
+    Public Sub Start(ParamArray args As String())
+        Dim argv As String() = {"StockMateFileTransfer.exe"}.Concat(args).ToArray()
+        mono_runtime_set_main_args(argv.Length, argv)
+        ui = New Thread(
+            Sub()
+                Dim timer As New Windows.Forms.Timer With {.Interval = 100}
+                AddHandler timer.Tick, AddressOf AnswerDialogs
+                timer.Start()
+                Form = Global.StockMateFileTransfer.My.MyProject.Forms.Main_Renamed
+                AddHandler Form.Shown, Sub() shown.Set()
+                AddHandler Form.FormClosed, Sub() shown.Set()
+                Global.StockMateFileTransfer.My.MyApplication.Main(args)
+                timer.Dispose()
+            End Sub)
+        ui.SetApartmentState(ApartmentState.STA)
+        ui.IsBackground = True
+        ui.Start()
+        If Not shown.Wait(60000) Then Throw New TimeoutException("The main window was not shown")
+    End Sub
+
+    ''' <summary>Answers for the boxes still to come, in order: a DialogResult for a message box, a string or Nothing (Cancel) for an input box. With none left a message box gets Yes or OK.</summary>
+    Public Sub Answer(ParamArray values As Object())
+        SyncLock answers
+            For Each value As Object In values
+                answers.Enqueue(value)
+            Next
+        End SyncLock
+    End Sub
+
+    ''' <summary>The texts of the boxes shown so far.</summary>
+    Public ReadOnly Property Messages As String()
+        Get
+            SyncLock dialogs
+                Return dialogs.ToArray()
+            End SyncLock
+        End Get
+    End Property
+
+    Private Function NextAnswer(ByVal otherwise As Object) As Object
+        SyncLock answers
+            If answers.Count = 0 Then Return otherwise
+            Return answers.Dequeue()
+        End SyncLock
+    End Function
+
+    Private Sub AnswerDialogs(ByVal sender As Object, ByVal e As EventArgs)
+        For Each dialog As Form In Application.OpenForms.Cast(Of Form)().ToArray()
+            If Not dialog.Visible OrElse Not dialog.Modal OrElse dialog.DialogResult <> DialogResult.None Then Continue For
+            Dim text As FieldInfo = dialog.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+            If text IsNot Nothing Then
+                SyncLock dialogs
+                    dialogs.Add(CStr(text.GetValue(dialog)))
+                End SyncLock
+                Dim buttons As String = dialog.GetType().GetField("msgbox_buttons", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(dialog).ToString()
+                dialog.DialogResult = CType(NextAnswer(If(buttons.StartsWith("YesNo"), DialogResult.Yes, DialogResult.OK)), DialogResult)
+            ElseIf dialog.GetType() Is GetType(Form) Then
+                SyncLock dialogs
+                    dialogs.Add(dialog.Controls.OfType(Of Label)().First().Text)
+                End SyncLock
+                Dim value As Object = NextAnswer(Nothing)
+                If value Is Nothing Then
+                    dialog.DialogResult = DialogResult.Cancel
+                Else
+                    dialog.Controls.OfType(Of TextBox)().First().Text = CStr(value)
+                    dialog.DialogResult = DialogResult.OK
+                End If
+            End If
+        Next
+    End Sub
+
+    ''' <summary>Runs an action on the program's thread and waits until it returns, while the boxes it shows are answered.</summary>
+    Public Sub Run(ByVal action As Action, Optional ByVal seconds As Integer = 120)
+        Dim done As IAsyncResult = Form.BeginInvoke(action)
+        If Not done.AsyncWaitHandle.WaitOne(seconds * 1000) Then Throw New TimeoutException("Still running after " & seconds & " s")
+        Form.EndInvoke(done)
+    End Sub
+
+    ''' <summary>Clicks a control as a user does: a button that is disabled or hidden does nothing.</summary>
+    Public Sub Click(ByVal control As Control)
+        Run(Sub()
+                If TypeOf control Is Button Then
+                    DirectCast(control, Button).PerformClick()
+                Else
+                    GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(control, {EventArgs.Empty})
+                End If
+            End Sub)
+    End Sub
+
+    Public Function Read(Of T)(ByVal value As Func(Of T)) As T
+        Return CType(Form.Invoke(value), T)
+    End Function
+
+    Public ReadOnly Property Status As String
+        Get
+            Return Read(Function() Form.StatusText.Text)
+        End Get
+    End Property
+
+    ''' <summary>A file of the C:\Stocks8 folder, which is the working folder here.</summary>
+    Public Function Settings(ByVal name As String) As String
+        Return Path.Combine(Folder, "C:\Stocks8\" & name)
+    End Function
+
+    ''' <summary>A file of the home folder; the program names them with backslashes.</summary>
+    Public Function HomeFile(ByVal name As String) As String
+        Return Home & name
+    End Function
+
+    ''' <summary>Saved devices as the program writes them: name, address, current.</summary>
+    Public Sub SaveDevices(ParamArray devices As Tuple(Of String, String, Boolean)())
+        File.WriteAllLines(Settings("bluetooth_settings.txt"), devices.Select(Function(d) """" & d.Item1 & """,""" & Convert.ToInt64(d.Item2, 16) & """,""" & d.Item3 & """"))
+    End Sub
+
+    ''' <summary>Starts a handheld stand-in with its storage in this run's folder.</summary>
+    Public Function StartHandheld(ByVal name As String, ByVal address As String, ByVal number As Integer) As Process
+        Dim storage As String = Storage(name)
+        Directory.CreateDirectory(storage)
+        Dim exe As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Handheld.exe")
+        Dim info As New ProcessStartInfo("mono", """" & exe & """ """ & storage & """ """ & name & """ " & address & " " & number) With {
+            .UseShellExecute = False, .RedirectStandardInput = True, .RedirectStandardOutput = True}
+        info.EnvironmentVariables("STOCKMATE_BLUETOOTH") = Folder & "/air"
+        Dim handheld As Process = Process.Start(info)
+        handhelds.Add(handheld)
+        Dim registration As String = Path.Combine(Folder, "air", address)
+        For wait As Integer = 1 To 200
+            If File.Exists(registration) AndAlso File.ReadAllLines(registration).Length = 2 Then Return handheld
+            Thread.Sleep(50)
+        Next
+        Throw New TimeoutException("The handheld stand-in did not start")
+    End Function
+
+    Public Sub StopHandheld(ByVal handheld As Process)
+        handheld.StandardInput.WriteLine()
+        handheld.WaitForExit(10000)
+    End Sub
+
+    Public Function Storage(ByVal name As String) As String
+        Return Path.Combine(Folder, "handheld-" & name)
+    End Function
+
+    ''' <summary>The files folder of an app on a handheld: drabevo.stockmate (liquor) or drabevo.stockmatef (food).</summary>
+    Public Function AppFiles(ByVal name As String, Optional ByVal app As String = "drabevo.stockmate") As String
+        Return Path.Combine(Storage(name), "android", "data", app, "files")
+    End Function
+
+    Public Function WaitFor(ByVal condition As Func(Of Boolean), Optional ByVal seconds As Integer = 30) As Boolean
+        For wait As Integer = 1 To seconds * 10
+            If condition() Then Return True
+            Thread.Sleep(100)
+        Next
+        Return condition()
+    End Function
+
+    Public ReadOnly Property Closed As Boolean
+        Get
+            Return ui Is Nothing OrElse ui.Join(0)
+        End Get
+    End Property
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If Not Closed Then
+            Try
+                Form.BeginInvoke(New Action(AddressOf Form.Close))
+            Catch ex As InvalidOperationException
+                ' Its window is gone already.
+            End Try
+            ui.Join(20000)
+        End If
+        For Each handheld As Process In handhelds
+            If Not handheld.HasExited Then StopHandheld(handheld)
+        Next
+        Environment.CurrentDirectory = Path.GetTempPath()
+        Directory.Delete(Folder, True)
+    End Sub
+End Class

@@ -1,0 +1,25 @@
+Public Class StartTests
+    <Fact>
+    Public Sub StartShowsTheOutletAndItsSavedDevices()
+        Using run As New ProgramRun()
+            run.SaveDevices(Tuple.Create("Bar handheld", "00112233AA01", False), Tuple.Create("Cellar handheld", "00112233AA02", True))
+            run.Start("L", "12", "Main Bar", run.Home, "3")
+            Assert.Equal("StockMate File Transfer  11.2b - Liquor", run.Read(Function() run.Form.Text))
+            Assert.Equal("12", run.Read(Function() run.Form.outid.Text))
+            Assert.Equal("Main Bar", run.Read(Function() run.Form.OutName.Text))
+            Assert.Equal({"Bar handheld", "Cellar handheld"}, run.Read(Function() run.Form.BluetoothComboBox.Items.Cast(Of String)().ToArray()))
+            Assert.Equal(1, run.Read(Function() run.Form.BluetoothComboBox.SelectedIndex))
+            Assert.True(run.Read(Function() run.Form.ButtonConnect.Visible))
+            Assert.Contains("Select your device", run.Status)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub StartWithTooFewArgumentsSaysSo()
+        Using run As New ProgramRun()
+            run.Start("L", "12")
+            Assert.True(run.WaitFor(Function() run.Messages.Length > 0))
+            Assert.Equal("Incorrect number of arguments passed into link program." & vbCrLf, run.Messages(0))
+        End Using
+    End Sub
+End Class
