@@ -151,10 +151,10 @@ Friend NotInheritable Class ProgramRun
 
     ''' <summary>Starts a handheld stand-in with its storage in this run's folder.</summary>
     Public Function StartHandheld(ByVal name As String, ByVal address As String, ByVal number As Integer) As Process
-        Dim storage As String = Storage(name)
-        Directory.CreateDirectory(storage)
+        Dim storageFolder As String = Storage(name)
+        Directory.CreateDirectory(storageFolder)
         Dim exe As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Handheld.exe")
-        Dim info As New ProcessStartInfo("mono", """" & exe & """ """ & storage & """ """ & name & """ " & address & " " & number) With {
+        Dim info As New ProcessStartInfo("mono", """" & exe & """ """ & storageFolder & """ """ & name & """ " & address & " " & number) With {
             .UseShellExecute = False, .RedirectStandardInput = True, .RedirectStandardOutput = True}
         info.EnvironmentVariables("STOCKMATE_BLUETOOTH") = Folder & "/air"
         Dim handheld As Process = Process.Start(info)
