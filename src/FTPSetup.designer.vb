@@ -55,6 +55,7 @@ Partial Class FTPSetup
         Me.ButtonPair = New System.Windows.Forms.Button()
         Me.Label6 = New System.Windows.Forms.Label()
         Me.BluetoothComboBox = New System.Windows.Forms.ComboBox()
+        Me.RestoreButton = New System.Windows.Forms.Button()
         Me.SuspendLayout()
         '
         'FTPPort
@@ -288,6 +289,20 @@ Partial Class FTPSetup
         Me.BluetoothComboBox.Size = New System.Drawing.Size(259, 24)
         Me.BluetoothComboBox.TabIndex = 25
         '
+        'RestoreButton
+        '
+        Me.RestoreButton.BackColor = System.Drawing.SystemColors.Control
+        Me.RestoreButton.Cursor = System.Windows.Forms.Cursors.Default
+        Me.RestoreButton.ForeColor = System.Drawing.SystemColors.ControlText
+        Me.RestoreButton.Location = New System.Drawing.Point(331, 202)
+        Me.RestoreButton.Margin = New System.Windows.Forms.Padding(4)
+        Me.RestoreButton.Name = "RestoreButton"
+        Me.RestoreButton.RightToLeft = System.Windows.Forms.RightToLeft.No
+        Me.RestoreButton.Size = New System.Drawing.Size(100, 49)
+        Me.RestoreButton.TabIndex = 26
+        Me.RestoreButton.Text = "Restore"
+        Me.RestoreButton.UseVisualStyleBackColor = False
+        '
         'FTPSetup
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(8, 16)
@@ -295,6 +310,7 @@ Partial Class FTPSetup
         Me.BackColor = System.Drawing.SystemColors.Control
         Me.ClientSize = New System.Drawing.Size(497, 262)
         Me.ControlBox = False
+        Me.Controls.Add(Me.RestoreButton)
         Me.Controls.Add(Me.BluetoothComboBox)
         Me.Controls.Add(Me.Label6)
         Me.Controls.Add(Me.ButtonPair)
@@ -334,6 +350,7 @@ Partial Class FTPSetup
     Public WithEvents ButtonPair As System.Windows.Forms.Button
     Public WithEvents Label6 As System.Windows.Forms.Label
     Friend WithEvents BluetoothComboBox As System.Windows.Forms.ComboBox
+    Public WithEvents RestoreButton As System.Windows.Forms.Button
 #End Region
 
 End Class

@@ -190,7 +190,7 @@ UpdateErr:
     ''' Restores only if a backup exists. It reloads the globals from the restored file and then
     ''' refreshes the fields.
     ''' </summary>
-    Private Sub RestoreButton_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
+    Private Sub RestoreButton_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles RestoreButton.Click
 
         On Error GoTo UpdateErr
         If file_exists(defhomedir & "\ftp_settings_backup.txt") Then 'is there a backup file

@@ -132,7 +132,7 @@ out:
         ' FileClose with no arguments closes every file opened with FileOpen, so file number 1 is
         ' free to reuse.
         FileClose()
-        FileOpen(1, "C:\Stocks8\ftp_settings.txt", OpenMode.Output)
+        FileOpen(1, defhomedir & "\ftp_settings.txt", OpenMode.Output)
         PrintLine(1, FTP_Address & ":" & FTP_Port)
         PrintLine(1, FTP_Username)
         PrintLine(1, FTP_Password)

@@ -6,7 +6,8 @@ Imports System.Threading
 
 ''' <summary>
 ''' Starts the program in the test process the way its own start does (My.Application with the
-''' main window's default instance) on a thread of its own, with a command line, a working folder
+''' main window's default instance) on one thread kept for all runs (Mono's Windows Forms posts
+''' a BackgroundWorker's completion to the first thread that had one), with a command line, a working folder
 ''' that holds the C:\Stocks8 files, a home folder and a Bluetooth air folder of its own. A timer
 ''' on that thread answers the message and input boxes the program shows and records their texts.
 ''' </summary>
@@ -24,7 +25,9 @@ Friend NotInheritable Class ProgramRun
     Private ReadOnly answers As New Queue(Of Object)
     Private ReadOnly handhelds As New List(Of Process)
     Private ReadOnly shown As New ManualResetEventSlim()
-    Private ui As Thread
+    Private ReadOnly finished As New ManualResetEventSlim(True)
+    Private Shared ReadOnly work As New Concurrent.BlockingCollection(Of Action)()
+    Private Shared ui As Thread
 
     Public Sub New()
         Folder = Path.Combine(Path.GetTempPath(), "stockmate-test-" & Guid.NewGuid().ToString("N"))
@@ -33,26 +36,41 @@ Friend NotInheritable Class ProgramRun
         Directory.CreateDirectory(Folder & "/air")
         Environment.CurrentDirectory = Folder
         Environment.SetEnvironmentVariable("STOCKMATE_BLUETOOTH", Folder & "/air")
+        ' The tests wait on pool threads; the program's BackgroundWorker needs one free.
+        ThreadPool.SetMinThreads(8, 8)
     End Sub
 
     ''' <summary>Starts the program with these arguments and waits until its start is done.</summary>
     Public Sub Start(ParamArray args As String())
         Dim argv As String() = {"StockMateFileTransfer.exe"}.Concat(args).ToArray()
         mono_runtime_set_main_args(argv.Length, argv)
-        ui = New Thread(
-            Sub()
-                Dim timer As New Windows.Forms.Timer With {.Interval = 100}
-                AddHandler timer.Tick, AddressOf AnswerDialogs
-                timer.Start()
-                Form = Global.StockMateFileTransfer.My.MyProject.Forms.Main_Renamed
-                AddHandler Form.Shown, Sub() shown.Set()
-                AddHandler Form.FormClosed, Sub() shown.Set()
-                Global.StockMateFileTransfer.My.MyApplication.Main(args)
-                timer.Dispose()
-            End Sub)
-        ui.SetApartmentState(ApartmentState.STA)
-        ui.IsBackground = True
-        ui.Start()
+        shown.Reset()
+        finished.Reset()
+        If ui Is Nothing Then
+            ui = New Thread(Sub()
+                                For Each job As Action In work.GetConsumingEnumerable()
+                                    job()
+                                Next
+                            End Sub)
+            ui.SetApartmentState(ApartmentState.STA)
+            ui.IsBackground = True
+            ui.Start()
+        End If
+        work.Add(Sub()
+                     Dim timer As New Windows.Forms.Timer With {.Interval = 100}
+                     AddHandler timer.Tick, AddressOf AnswerDialogs
+                     timer.Start()
+                     Global.StockMateFileTransfer.My.MyProject.Forms.FTPSetup = Nothing
+                     Form = Global.StockMateFileTransfer.My.MyProject.Forms.Main_Renamed
+                     AddHandler Form.Shown, Sub() shown.Set()
+                     AddHandler Form.FormClosed, Sub() shown.Set()
+                     Try
+                         Global.StockMateFileTransfer.My.MyApplication.Main(args)
+                     Finally
+                         timer.Dispose()
+                         finished.Set()
+                     End Try
+                 End Sub)
         If Not shown.Wait(60000) Then Throw New TimeoutException("The main window was not shown")
     End Sub
 
@@ -83,14 +101,15 @@ Friend NotInheritable Class ProgramRun
 
     Private Sub AnswerDialogs(ByVal sender As Object, ByVal e As EventArgs)
         For Each dialog As Form In Application.OpenForms.Cast(Of Form)().ToArray()
-            If Not dialog.Visible OrElse Not dialog.Modal OrElse dialog.DialogResult <> DialogResult.None Then Continue For
+            If dialog.InvokeRequired OrElse Not dialog.Visible OrElse Not dialog.Modal OrElse dialog.DialogResult <> DialogResult.None Then Continue For
             Dim text As FieldInfo = dialog.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
             If text IsNot Nothing Then
                 SyncLock dialogs
                     dialogs.Add(CStr(text.GetValue(dialog)))
                 End SyncLock
                 Dim buttons As String = dialog.GetType().GetField("msgbox_buttons", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(dialog).ToString()
-                dialog.DialogResult = CType(NextAnswer(If(buttons.StartsWith("YesNo"), DialogResult.Yes, DialogResult.OK)), DialogResult)
+                Dim answer As String = NextAnswer(If(buttons.StartsWith("YesNo"), DialogResult.Yes, DialogResult.OK)).ToString()
+                dialog.Controls.OfType(Of Button)().First(Function(button) button.Text = answer).PerformClick()
             ElseIf dialog.GetType() Is GetType(Form) Then
                 SyncLock dialogs
                     dialogs.Add(dialog.Controls.OfType(Of Label)().First().Text)
@@ -113,15 +132,34 @@ Friend NotInheritable Class ProgramRun
         Form.EndInvoke(done)
     End Sub
 
-    ''' <summary>Clicks a control as a user does: a button that is disabled or hidden does nothing.</summary>
+    ''' <summary>Clicks a control as a user does (a button that is disabled or hidden does nothing) and waits until its handler returns.</summary>
     Public Sub Click(ByVal control As Control)
-        Run(Sub()
-                If TypeOf control Is Button Then
-                    DirectCast(control, Button).PerformClick()
-                Else
-                    GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(control, {EventArgs.Empty})
-                End If
-            End Sub)
+        Run(Sub() ClickNow(control))
+    End Sub
+
+    ''' <summary>Clicks a control and goes on at once, for a button that opens a window.</summary>
+    Public Sub ClickLater(ByVal control As Control)
+        Form.BeginInvoke(New Action(Sub() ClickNow(control)))
+    End Sub
+
+    Private Shared Sub ClickNow(ByVal control As Control)
+        If TypeOf control Is Button Then
+            DirectCast(control, Button).PerformClick()
+        Else
+            GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(control, {EventArgs.Empty})
+        End If
+    End Sub
+
+    ''' <summary>The Setup dialog, the default instance the program shows.</summary>
+    Public ReadOnly Property Setup As FTPSetup
+        Get
+            Return Read(Function() Global.StockMateFileTransfer.My.MyProject.Forms.FTPSetup)
+        End Get
+    End Property
+
+    ''' <summary>What a window manager does for the main window shown again: Xvfb has none, so its Activated event is raised here.</summary>
+    Public Sub Activated()
+        Run(Sub() GetType(Form).GetMethod("OnActivated", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Form, {EventArgs.Empty}))
     End Sub
 
     Public Function Read(Of T)(ByVal value As Func(Of T)) As T
@@ -191,19 +229,21 @@ Friend NotInheritable Class ProgramRun
 
     Public ReadOnly Property Closed As Boolean
         Get
-            Return ui Is Nothing OrElse ui.Join(0)
+            Return finished.IsSet
         End Get
     End Property
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        If Not Closed Then
+        ' Closes the program's windows, the last opened first, until its thread ends.
+        For attempt As Integer = 1 To 40
+            If Closed OrElse Form Is Nothing Then Exit For
             Try
-                Form.BeginInvoke(New Action(AddressOf Form.Close))
+                Form.BeginInvoke(New Action(Sub() Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(window) Not window.InvokeRequired)?.Close()))
             Catch ex As InvalidOperationException
-                ' Its window is gone already.
+                ' The main window is gone already.
             End Try
-            ui.Join(20000)
-        End If
+            finished.Wait(500)
+        Next
         For Each handheld As Process In handhelds
             If Not handheld.HasExited Then StopHandheld(handheld)
         Next
