@@ -475,8 +475,8 @@ L2:
 
             ' set_button_status relies on this marker, so removing it disables Send in
             ' single-device mode.
-            If file_exists(HomeDir + "\hhcomms\" + outletdir_PC + "\" + notsent_filename) Then
-                Kill(HomeDir + "\hhcomms\" + outletdir_PC + "\" + notsent_filename)
+            If file_exists(HomeDir + "\hhcomms\" + outletdir_PC + notsent_filename) Then
+                Kill(HomeDir + "\hhcomms\" + outletdir_PC + notsent_filename)
             End If
 
             ' This applies only in single-device mode. When the device list is shown,
@@ -1168,11 +1168,11 @@ L4:
         Dim i As Short
         update_status("Removing old files ...")
         For i = 0 To 30
-            Call Kill(HomeDir + "\HHComms\" + outletdir_PC + PC_Q_Files(i))
+            Call Kill(HomeDir + "\hhcomms\" + outletdir_PC + PC_Q_Files(i))
         Next i
-        Call Kill(HomeDir + "\HHComms\" + outletdir_PC + "hh" + hh_num + "_audit.txt")
-        Call Kill(HomeDir + "\HHComms\" + outletdir_PC + "hh" + hh_num + "_change.txt")
-        Call Kill(HomeDir + "\HHComms\" + outletdir_PC + "hh" + hh_num + "_money.txt")
+        Call Kill(HomeDir + "\hhcomms\" + outletdir_PC + "hh" + hh_num + "_audit.txt")
+        Call Kill(HomeDir + "\hhcomms\" + outletdir_PC + "hh" + hh_num + "_change.txt")
+        Call Kill(HomeDir + "\hhcomms\" + outletdir_PC + "hh" + hh_num + "_money.txt")
 L0:
         Exit Sub
 L1:
