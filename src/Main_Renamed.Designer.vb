@@ -34,6 +34,8 @@ Partial Class Main_Renamed
     Friend WithEvents BluetoothComboBox As System.Windows.Forms.ComboBox
     Public WithEvents ButtonConnect As System.Windows.Forms.Button
     Public WithEvents ViewLogButton As System.Windows.Forms.Button
+    Public WithEvents DownloadButton As System.Windows.Forms.Button
+    Public WithEvents AuthoriseButton As System.Windows.Forms.Button
     'NOTE: The following procedure is required by the Windows Form Designer
     'It can be modified using the Windows Form Designer.
     'Do not modify it using the code editor.
@@ -59,6 +61,8 @@ Partial Class Main_Renamed
         Me.BluetoothComboBox = New System.Windows.Forms.ComboBox()
         Me.ButtonConnect = New System.Windows.Forms.Button()
         Me.ViewLogButton = New System.Windows.Forms.Button()
+        Me.DownloadButton = New System.Windows.Forms.Button()
+        Me.AuthoriseButton = New System.Windows.Forms.Button()
         CType(Me.Picture1, System.ComponentModel.ISupportInitialize).BeginInit()
         CType(Me.Image1, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.SuspendLayout()
@@ -291,12 +295,42 @@ Partial Class Main_Renamed
         Me.ViewLogButton.Text = "View" & Global.Microsoft.VisualBasic.ChrW(13) & Global.Microsoft.VisualBasic.ChrW(10) & "Log"
         Me.ViewLogButton.UseVisualStyleBackColor = False
         '
+        'DownloadButton
+        '
+        Me.DownloadButton.BackColor = System.Drawing.SystemColors.Control
+        Me.DownloadButton.Cursor = System.Windows.Forms.Cursors.Default
+        Me.DownloadButton.ForeColor = System.Drawing.SystemColors.ControlText
+        Me.DownloadButton.Location = New System.Drawing.Point(19, 441)
+        Me.DownloadButton.Margin = New System.Windows.Forms.Padding(4)
+        Me.DownloadButton.Name = "DownloadButton"
+        Me.DownloadButton.RightToLeft = System.Windows.Forms.RightToLeft.No
+        Me.DownloadButton.Size = New System.Drawing.Size(80, 53)
+        Me.DownloadButton.TabIndex = 21
+        Me.DownloadButton.Text = "Send" & Global.Microsoft.VisualBasic.ChrW(13) & Global.Microsoft.VisualBasic.ChrW(10) & "App"
+        Me.DownloadButton.UseVisualStyleBackColor = False
+        '
+        'AuthoriseButton
+        '
+        Me.AuthoriseButton.BackColor = System.Drawing.SystemColors.Control
+        Me.AuthoriseButton.Cursor = System.Windows.Forms.Cursors.Default
+        Me.AuthoriseButton.ForeColor = System.Drawing.SystemColors.ControlText
+        Me.AuthoriseButton.Location = New System.Drawing.Point(164, 441)
+        Me.AuthoriseButton.Margin = New System.Windows.Forms.Padding(4)
+        Me.AuthoriseButton.Name = "AuthoriseButton"
+        Me.AuthoriseButton.RightToLeft = System.Windows.Forms.RightToLeft.No
+        Me.AuthoriseButton.Size = New System.Drawing.Size(80, 53)
+        Me.AuthoriseButton.TabIndex = 22
+        Me.AuthoriseButton.Text = "Authorise"
+        Me.AuthoriseButton.UseVisualStyleBackColor = False
+        '
         'Main_Renamed
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(8.0!, 16.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.BackColor = System.Drawing.SystemColors.Control
-        Me.ClientSize = New System.Drawing.Size(547, 443)
+        Me.ClientSize = New System.Drawing.Size(547, 510)
+        Me.Controls.Add(Me.DownloadButton)
+        Me.Controls.Add(Me.AuthoriseButton)
         Me.Controls.Add(Me.Picture1)
         Me.Controls.Add(Me.ViewLogButton)
         Me.Controls.Add(Me.ButtonConnect)

@@ -218,7 +218,7 @@ L4:
     ''' Sends both the liquor and the food app by toggling doing_food twice. The last
     ''' set_product_files(1) restores the name tables for the starting mode.
     ''' </summary>
-    Private Sub DownloadButton_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
+    Private Sub DownloadButton_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles DownloadButton.Click
         On Error GoTo L2
         Dim msg As String
         'Copies program to handheld
@@ -1875,7 +1875,7 @@ L1:
     ''' The auth file must be copied locally before AUTHORISE is sent. If that copy fails, nothing
     ''' is sent.
     ''' </summary>
-    Private Sub AuthoriseButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub AuthoriseButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AuthoriseButton.Click
 
         Dim success As Boolean
         success = Auth.copy_hhauth_file(hh_num)

@@ -27,7 +27,8 @@ Friend NotInheritable Class ProgramRun
     Private ReadOnly shown As New ManualResetEventSlim()
     Private ReadOnly finished As New ManualResetEventSlim(True)
     Private Shared ReadOnly work As New Concurrent.BlockingCollection(Of Action)()
-    Private Shared ui As Thread
+    Private Shared ReadOnly ui As Thread = StartThread()
+    Private alone As Boolean
 
     Public Sub New()
         Folder = Path.Combine(Path.GetTempPath(), "stockmate-test-" & Guid.NewGuid().ToString("N"))
@@ -40,23 +41,33 @@ Friend NotInheritable Class ProgramRun
         ThreadPool.SetMinThreads(8, 8)
     End Sub
 
+    Private Shared Function StartThread() As Thread
+        Dim thread As New Thread(Sub()
+                                     ' Mono's Windows Forms posts every BackgroundWorker's completion to this thread.
+                                     SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
+                                     For Each job As Action In work.GetConsumingEnumerable()
+                                         job()
+                                     Next
+                                 End Sub)
+        thread.SetApartmentState(ApartmentState.STA)
+        thread.IsBackground = True
+        thread.Start()
+        Return thread
+    End Function
+
+    ''' <summary>Starts the program on a thread of its own, for a start that never ends its loop (Mono's Application.Exit followed by a message box).</summary>
+    Public Sub StartAlone(ParamArray args As String())
+        alone = True
+        Start(args)
+    End Sub
+
     ''' <summary>Starts the program with these arguments and waits until its start is done.</summary>
     Public Sub Start(ParamArray args As String())
         Dim argv As String() = {"StockMateFileTransfer.exe"}.Concat(args).ToArray()
         mono_runtime_set_main_args(argv.Length, argv)
         shown.Reset()
         finished.Reset()
-        If ui Is Nothing Then
-            ui = New Thread(Sub()
-                                For Each job As Action In work.GetConsumingEnumerable()
-                                    job()
-                                Next
-                            End Sub)
-            ui.SetApartmentState(ApartmentState.STA)
-            ui.IsBackground = True
-            ui.Start()
-        End If
-        work.Add(Sub()
+        Dim job As Action = Sub()
                      Dim timer As New Windows.Forms.Timer With {.Interval = 100}
                      AddHandler timer.Tick, AddressOf AnswerDialogs
                      timer.Start()
@@ -70,7 +81,14 @@ Friend NotInheritable Class ProgramRun
                          timer.Dispose()
                          finished.Set()
                      End Try
-                 End Sub)
+                 End Sub
+        If alone Then
+            Dim thread As New Thread(Sub() job()) With {.IsBackground = True}
+            thread.SetApartmentState(ApartmentState.STA)
+            thread.Start()
+        Else
+            work.Add(job)
+        End If
         If Not shown.Wait(60000) Then Throw New TimeoutException("The main window was not shown")
     End Sub
 
@@ -128,7 +146,7 @@ Friend NotInheritable Class ProgramRun
     ''' <summary>Runs an action on the program's thread and waits until it returns, while the boxes it shows are answered.</summary>
     Public Sub Run(ByVal action As Action, Optional ByVal seconds As Integer = 120)
         Dim done As IAsyncResult = Form.BeginInvoke(action)
-        If Not done.AsyncWaitHandle.WaitOne(seconds * 1000) Then Throw New TimeoutException("Still running after " & seconds & " s")
+        If Not done.AsyncWaitHandle.WaitOne(seconds * 1000) Then Throw New TimeoutException("Still running after " & seconds & " s: " & Form.StatusText.Text & String.Join("|", Messages))
         Form.EndInvoke(done)
     End Sub
 
@@ -234,16 +252,14 @@ Friend NotInheritable Class ProgramRun
     End Property
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        ' Closes the program's windows, the last opened first, until its thread ends.
+        ' Closes the program's windows, the last opened first, until its run ends.
         For attempt As Integer = 1 To 40
-            If Closed OrElse Form Is Nothing Then Exit For
-            Try
-                Form.BeginInvoke(New Action(Sub() Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(window) Not window.InvokeRequired)?.Close()))
-            Catch ex As InvalidOperationException
-                ' The main window is gone already.
-            End Try
+            If Closed OrElse alone OrElse Form Is Nothing Then Exit For
+            Form.BeginInvoke(New Action(Sub() Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(window) Not window.InvokeRequired)?.Close()))
             finished.Wait(500)
         Next
+        ' The Connector thread ends with the connection; one still running would clear the next run's connectorRunning.
+        connector?.Join(10000)
         For Each handheld As Process In handhelds
             If Not handheld.HasExited Then StopHandheld(handheld)
         Next

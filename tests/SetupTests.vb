@@ -104,6 +104,7 @@ Public Class SetupTests
             Assert.Empty(run.Messages)
             Assert.True(File.Exists(Path.Combine(run.Folder, "C:\Cellar\ftp_settings_backup.txt")))
             defhomedir = "C:\Stocks8"
+            launch_appname = "StockManager"
         End Using
     End Sub
 End Class

@@ -17,9 +17,36 @@ Public Class StartTests
     <Fact>
     Public Sub StartWithTooFewArgumentsSaysSo()
         Using run As New ProgramRun()
-            run.Start("L", "12")
+            run.StartAlone("L", "12")
             Assert.True(run.WaitFor(Function() run.Messages.Length > 0))
             Assert.Equal("Incorrect number of arguments passed into link program." & vbCrLf, run.Messages(0))
+        End Using
+    End Sub
+End Class
+
+Public Class WindowTests
+    <Fact>
+    Public Sub ViewLogSaysWhenThereIsNoAuditTrail()
+        Using run As New ProgramRun()
+            run.Start("L", "12", "Main Bar", run.Home, "3")
+            run.Click(run.Form.ViewLogButton)
+            Assert.Equal({"Audit trail not found"}, run.Messages)
+            File.WriteAllText(run.HomeFile("\stockmate_liquor.log"), "a line")
+            ' The log goes to Process.Start, which under Mono 6.8 cannot open a document and says so.
+            Dim failure As Exception = Record.Exception(Sub() run.Click(run.Form.ViewLogButton))
+            Assert.Equal(1, run.Messages.Length)
+            Assert.IsType(Of ComponentModel.Win32Exception)(failure.InnerException)
+            Assert.Contains("Process.Start", failure.InnerException.StackTrace)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub QuitClosesTheProgramAndDropsTheConnection()
+        Using run As New ProgramRun()
+            TransferTests.StartConnected(run, "L")
+            run.Click(run.Form.QuitButton)
+            Assert.True(run.WaitFor(Function() run.Closed))
+            Assert.Null(btclient)
         End Using
     End Sub
 End Class
