@@ -1,3 +1,5 @@
+<Assembly: TestCollectionOrderer("StockMateFileTransfer.Tests.WrongArgumentsLast", "StockMateFileTransfer.Tests")>
+
 Public Class StartTests
     <Fact>
     Public Sub StartShowsTheOutletAndItsSavedDevices()
@@ -11,15 +13,6 @@ Public Class StartTests
             Assert.Equal(1, run.Read(Function() run.Form.BluetoothComboBox.SelectedIndex))
             Assert.True(run.Read(Function() run.Form.ButtonConnect.Visible))
             Assert.Contains("Select your device", run.Status)
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub StartWithTooFewArgumentsSaysSo()
-        Using run As New ProgramRun()
-            run.StartAlone("L", "12")
-            Assert.True(run.WaitFor(Function() run.Messages.Length > 0))
-            Assert.Equal("Incorrect number of arguments passed into link program." & vbCrLf, run.Messages(0))
         End Using
     End Sub
 End Class
@@ -49,4 +42,27 @@ Public Class WindowTests
             Assert.Null(btclient)
         End Using
     End Sub
+End Class
+
+''' <summary>
+''' Runs last: after Mono's Application.Exit and the message box that follows it, Windows Forms
+''' in this process no longer ends a run's loop.
+''' </summary>
+Public Class WrongArgumentsTests
+    <Fact>
+    Public Sub StartWithTooFewArgumentsSaysSo()
+        Using run As New ProgramRun()
+            run.StartAlone("L", "12")
+            Assert.True(run.WaitFor(Function() run.Messages.Length > 0))
+            Assert.Equal("Incorrect number of arguments passed into link program." & vbCrLf, run.Messages(0))
+        End Using
+    End Sub
+End Class
+
+Public Class WrongArgumentsLast
+    Implements ITestCollectionOrderer
+
+    Public Function OrderTestCollections(ByVal collections As IEnumerable(Of Abstractions.ITestCollection)) As IEnumerable(Of Abstractions.ITestCollection) Implements ITestCollectionOrderer.OrderTestCollections
+        Return collections.OrderBy(Function(collection) collection.DisplayName.EndsWith(".WrongArgumentsTests"))
+    End Function
 End Class
