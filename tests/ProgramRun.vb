@@ -37,8 +37,6 @@ Friend NotInheritable Class ProgramRun
         Directory.CreateDirectory(Folder & "/air")
         Environment.CurrentDirectory = Folder
         Environment.SetEnvironmentVariable("STOCKMATE_BLUETOOTH", Folder & "/air")
-        ' The tests wait on pool threads; the program's BackgroundWorker needs one free.
-        ThreadPool.SetMinThreads(8, 8)
     End Sub
 
     Private Shared Function StartThread() As Thread
