@@ -253,7 +253,8 @@ Friend NotInheritable Class ProgramRun
         ' Closes the program's windows, the last opened first, until its run ends.
         For attempt As Integer = 1 To 40
             If Closed OrElse alone OrElse Form Is Nothing Then Exit For
-            Form.BeginInvoke(New Action(Sub() Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(window) Not window.InvokeRequired)?.Close()))
+            ' A close still queued when this run ends must not reach the next run's windows.
+            Form.BeginInvoke(New Action(Sub() If Not finished.IsSet Then Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(window) Not window.InvokeRequired)?.Close()))
             finished.Wait(500)
         Next
         ' The Connector thread ends with the connection; one still running would clear the next run's connectorRunning.
