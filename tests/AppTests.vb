@@ -1,6 +1,5 @@
 Public Class AppTests
     Private Shared Sub PutProgram(ByVal run As ProgramRun, ByVal name As String)
-        Directory.CreateDirectory(run.Home)
         File.WriteAllText(run.HomeFile("\hhprogs\" & name), "program " & name)
     End Sub
 

@@ -82,7 +82,6 @@ Public Class SetupTests
     <Fact>
     Public Sub RestoreBringsBackTheBackup()
         Using run As New ProgramRun()
-            Directory.CreateDirectory(run.Folder)
             File.WriteAllText(run.Settings("ftp_settings.txt"), "10.0.0.1:21" & vbCrLf & "old" & vbCrLf & "oldpass" & vbCrLf)
             File.WriteAllText(run.Settings("ftp_settings_backup.txt"), "10.0.0.5:2121" & vbCrLf & "user" & vbCrLf & "secret" & vbCrLf)
             run.Start("L", "12", "Main Bar", run.Home, "3")
@@ -97,7 +96,6 @@ Public Class SetupTests
     <Fact>
     Public Sub CloseInCellarModeSavesUnderItsOwnFolder()
         Using run As New ProgramRun()
-            Directory.CreateDirectory(run.Folder)
             run.Start("C", "12", "Main Bar", run.Home, "3")
             Dim setup As FTPSetup = OpenSetup(run)
             run.Click(setup.CloseButton)

@@ -1,7 +1,6 @@
 Public Class TransferTests
     ''' <summary>Starts the program for outlet 12 connected to handheld 7, with these product files prepared and the not-sent marker.</summary>
     Friend Shared Sub StartConnected(ByVal run As ProgramRun, ByVal mode As String, ParamArray products As String())
-        Directory.CreateDirectory(run.Home)
         For Each name As String In products
             File.WriteAllText(run.HomeFile("\hhcomms\out12\" & name), "contents of " & name)
         Next
