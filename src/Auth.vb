@@ -45,6 +45,7 @@ Module Auth
                         dum_unit = HomeDir & "\hhprogs\" & hh_prefix & "_auth" & user_choice & ".txt"
                         If file_exists(dum_unit) = False Then
                             MsgBox("Authorisation file not found for StockMate " & user_choice)
+                            user_choice = ""
                         Else
                             hh_num = user_choice
                             user_choice = "a"

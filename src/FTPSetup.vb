@@ -238,14 +238,20 @@ UpdateErr:
     Private Sub BTWorker_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles BTWorker.DoWork
         ' Runs on a pool thread and must not touch controls. Results go through the two array
         ' fields, which RunWorkerCompleted reads on the UI thread.
-        Dim btClient As BluetoothClient = New BluetoothClient()
+        Using btClient As BluetoothClient = New BluetoothClient()
 
-        'Get Discovered and Paired devices
-        Me.discoveredDevices = btClient.DiscoverDevices().ToArray()
-        Me.pairedDevices = btClient.PairedDevices.ToArray()
+            'Get Discovered and Paired devices
+            Me.discoveredDevices = btClient.DiscoverDevices().ToArray()
+            Me.pairedDevices = btClient.PairedDevices.ToArray()
+        End Using
     End Sub
     Private Sub BTWorker_RunWorkerCompleted(ByVal sender As System.Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles BTWorker.RunWorkerCompleted
         msgform.Dispose()
+        If e.Error IsNot Nothing Then
+            switchBluetooth(False)
+            MsgBox("Error : " & e.Error.Message)
+            Exit Sub
+        End If
         PairingComboBox.Items.Clear()
         Dim existingBT As Boolean = False
         'Show nearby devices
@@ -297,13 +303,13 @@ UpdateErr:
                 Exit Sub
             End If
 
+            ' RunWorkerAsync throws while a scan is still busy, so a second Discover lands in the
+            ' Catch before it makes a dialog, and switches Bluetooth off.
+            BTWorker.RunWorkerAsync()
+
             msgform = New StatusDialog()
             msgform.setText("Find Bluetooth Devices", "Scanning")
             msgform.Show()
-
-            ' RunWorkerAsync throws while a scan is still busy, so a second Discover lands in the
-            ' Catch and switches Bluetooth off.
-            BTWorker.RunWorkerAsync()
         Catch ex As Exception
             MsgBox("Error : " & ex.Message)
             switchBluetooth(False)

@@ -189,6 +189,8 @@ out:
 
                 lineStr = reader.ReadLine()
             Loop
+            reader.Close()
+            response.Close()
 
             ' Every failure is written to the audit trail. Nothing is returned only when
             ' flagErrors is set and the error is not "file unavailable". Otherwise the names

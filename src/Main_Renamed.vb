@@ -520,9 +520,9 @@ L4:
 
         If connectorCheck() = False Then Exit Function
 
-        ' At most two attempts. A 10053 socket error (connection aborted) stops retrying. An
-        ' exception with no inner SocketException reconnects through Login, which replaces
-        ' btclient and btep, and counts as one attempt.
+        ' At most two attempts. A 10053 socket error (connection aborted) stops retrying, and any
+        ' other socket error counts as one attempt. An exception with no inner SocketException
+        ' reconnects through Login, which replaces btclient and btep, and counts as one attempt.
         While attempt < 3
             Try
                 ' A BTDeviceID of 0 is treated as no device selected.
@@ -576,6 +576,8 @@ L4:
                     If soex.ErrorCode = 10053 Then
                         attempt = 3
                         update_status("Connection lost")
+                    Else
+                        attempt += 1
                     End If
                 Else
                     update_status("Send failed - retrying")
@@ -694,6 +696,7 @@ L4:
             targetfile = local_filename
             BTSendMessage("GETFILE#" + server_filename + "#" + local_filename)
             BTWait(20)
+            Return file_exists(local_filename)
         Catch ex As Exception
             MsgBox("Error : " + ex.Message)
             Return False
@@ -1160,8 +1163,8 @@ L4:
     End Sub
 
     ''' <summary>
-    ''' Error 53 resumes at the next Kill, so missing files are skipped one at a time. The names
-    ''' built here use the "hh" prefix.
+    ''' Error 53 resumes at the next Kill, so missing files are skipped one at a time. The audit,
+    ''' change and money names are the mode's own, from set_product_files.
     ''' </summary>
     Private Sub delete_pc_quantities()
         On Error GoTo L1
@@ -1170,9 +1173,9 @@ L4:
         For i = 0 To 30
             Call Kill(HomeDir + "\hhcomms\" + outletdir_PC + PC_Q_Files(i))
         Next i
-        Call Kill(HomeDir + "\hhcomms\" + outletdir_PC + "hh" + hh_num + "_audit.txt")
-        Call Kill(HomeDir + "\hhcomms\" + outletdir_PC + "hh" + hh_num + "_change.txt")
-        Call Kill(HomeDir + "\hhcomms\" + outletdir_PC + "hh" + hh_num + "_money.txt")
+        Call Kill(HomeDir + "\hhcomms\" + outletdir_PC + PC_Q_Files(32))
+        Call Kill(HomeDir + "\hhcomms\" + outletdir_PC + PC_Q_Files(33))
+        Call Kill(HomeDir + "\hhcomms\" + outletdir_PC + PC_Q_Files(34))
 L0:
         Exit Sub
 L1:
@@ -1519,9 +1522,9 @@ L1:
     ''' Runs on the Connector thread for as long as the connection lasts. Each frame starts with an
     ''' Int32. A positive value is the byte length of a UTF-8 text reply, and a value equal to
     ''' STREAM_PREFIX starts a data block. The positive test comes first, so STREAM_PREFIX must not
-    ''' be positive, or data blocks would be read as text. Any other value, a malformed reply or a
-    ''' checksum mismatch ends the loop through the Catch and clears connectorRunning. After that,
-    ''' connectorCheck fails for every action until Login runs again.
+    ''' be positive, or data blocks would be read as text. Any other value, a malformed reply, a
+    ''' block cut short or a checksum mismatch ends the loop through the Catch and clears
+    ''' connectorRunning. After that, connectorCheck fails for every action until Login runs again.
     ''' </summary>
     Private Sub startConnection()
 
@@ -1593,6 +1596,7 @@ L1:
                             While received < dataLength
                                 Dim read_size As Long = dataLength - received
                                 Dim number_read As Integer = networkStream.Read(data, 0, Math.Min(data.Length, CInt(read_size)))
+                                If number_read = 0 Then Throw New EndOfStreamException()
                                 writer.Write(data, 0, number_read)
                                 checksum.Update(New ArraySegment(Of Byte)(data, 0, number_read))
                                 received += number_read
@@ -1605,6 +1609,7 @@ L1:
                         While received < dataLength
                             Dim read_size As Long = dataLength - received
                             Dim number_read As Integer = networkStream.Read(data, 0, Math.Min(data.Length, CInt(read_size)))
+                            If number_read = 0 Then Throw New EndOfStreamException()
                             checksum.Update(New ArraySegment(Of Byte)(data, 0, number_read))
                             received += number_read
                         End While
@@ -1740,6 +1745,7 @@ L1:
         If cmdlist.Length < 5 Then
             MsgBox("Incorrect number of arguments passed into link program." + vbCrLf)
             Application.Exit()
+            Exit Sub
         End If
 
         '*** check for F/L C/F  i.e. test frig so that both liquor and food folders exist on the same PC
@@ -1775,6 +1781,7 @@ L1:
         Else
             MsgBox("Link program called with incorrect paramaters.")
             Application.Exit()
+            Exit Sub
         End If
 
         '** extract the outlet id
@@ -1802,6 +1809,7 @@ L1:
             '** can't connect to app, so bail out
             MsgBox("Cannot find home folder " & HomeDir)
             Application.Exit()
+            Exit Sub
         End If
 
         If doing_food Then

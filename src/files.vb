@@ -100,7 +100,7 @@ End Module
                         End If
                     Catch ex As FileIO.MalformedLineException
                         MsgBox("Error in bluetooth settings file")
-                        Stop
+                        If Debugger.IsAttached Then Stop
                     End Try
                 End While
                 parser.Close()
@@ -109,12 +109,13 @@ End Module
         End Sub
 
         Public Sub write()
-            ' The whole file is rewritten from the lists. Every field is quoted so names
-            ' containing commas read back through the quoted-field parser.
+            ' The whole file is rewritten from the lists. Every field is quoted, and quotes in a
+            ' name doubled, so names containing commas or quotes read back through the
+            ' quoted-field parser.
             If File.Exists(btfilename) Then File.Delete(btfilename)
             Dim writer As New StreamWriter(btfilename)
             For ctr As Int64 = 0 To names.Count - 1
-                writer.WriteLine("""" & names(ctr) & """,""" & addresses(ctr) & """,""" & current(ctr) & """")
+                writer.WriteLine("""" & names(ctr).Replace("""", """""") & """,""" & addresses(ctr) & """,""" & current(ctr) & """")
             Next
             writer.Close()
         End Sub

@@ -45,8 +45,8 @@ Public Class ConnectTests
         End Using
     End Sub
 
-    ''' <summary>A handheld that answers every text with the frames that reply makes of it.</summary>
-    Private Shared Sub FakeHandheld(ByVal run As ProgramRun, ByVal address As String, ByVal reply As Func(Of String, Byte()))
+    ''' <summary>A handheld that answers every text with the frames that reply makes of it, and hangs up after its first answer if asked.</summary>
+    Private Shared Sub FakeHandheld(ByVal run As ProgramRun, ByVal address As String, ByVal reply As Func(Of String, Byte()), Optional ByVal hangUp As Boolean = False)
         Dim listener As New TcpListener(IPAddress.Loopback, 0)
         listener.Start()
         File.WriteAllLines(Path.Combine(run.Folder, "air", address), {"Fake", CType(listener.LocalEndpoint, IPEndPoint).Port.ToString()})
@@ -63,7 +63,7 @@ Public Class ConnectTests
                             reader.ReadInt64()
                             Dim bytes As Byte() = reply(text)
                             client.GetStream().Write(bytes, 0, bytes.Length)
-                        Loop
+                        Loop Until hangUp
                     Catch ex As IOException
                     End Try
                 End Using
@@ -86,10 +86,13 @@ Public Class ConnectTests
         End Using
     End Function
 
-    <Fact>
-    Public Sub ABlockWithAWrongChecksumDropsTheConnection()
+    ''' <summary>A block with a wrong checksum, and a block the handheld hangs up in after sending its text and block header (23 of 32 bytes).</summary>
+    <Theory>
+    <InlineData(12345L, 32)>
+    <InlineData(65537L, 23)>
+    Public Sub ABlockWithAWrongChecksumOrCutShortDropsTheConnection(ByVal checksum As Long, ByVal sent As Integer)
         Using run As New ProgramRun()
-            FakeHandheld(run, "00112233AA09", Function(text) Frames("HHNUM 3", 12345))
+            FakeHandheld(run, "00112233AA09", Function(text) Frames("HHNUM 3", checksum).Take(sent).ToArray(), sent < 32)
             run.SaveDevices(Tuple.Create("Fake", "00112233AA09", True))
             run.Start("L", "12", "Main Bar", run.Home, "3")
             Assert.DoesNotContain("Connected ( handheld", run.Status)

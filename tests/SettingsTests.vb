@@ -23,6 +23,17 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
+    Public Sub ANameWithQuotesIsReadBackAtTheNextStart()
+        Using run As New ProgramRun()
+            Dim settings As New BluetoothSettings()
+            settings.add("Tom's ""Bar"" handheld", "1", True)
+            run.Start("L", "12", "Main Bar", run.Home, "3")
+            Assert.Empty(run.Messages)
+            Assert.Equal({"Tom's ""Bar"" handheld"}, run.Read(Function() run.Form.BluetoothComboBox.Items.Cast(Of String)().ToArray()))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub OldFtpSettingsHandTheirDeviceToTheBluetoothSettings()
         Using run As New ProgramRun()
             File.WriteAllText(run.Settings("ftp_settings.txt"), String.Join(vbCrLf, "10.0.0.5:2121", "user", "secret", "BT", "HH7", "73588255419"))

@@ -30,9 +30,16 @@ Public Class SetupTests
         Using run As New ProgramRun()
             run.Start("L", "12", "Main Bar", run.Home, "3")
             Dim setup As FTPSetup = OpenSetup(run)
+            ' A scan that fails: the stand-in's air is a file here, not a folder.
+            File.WriteAllText(run.Folder & "/no-air", "")
+            Environment.SetEnvironmentVariable("STOCKMATE_BLUETOOTH", run.Folder & "/no-air")
             run.Click(setup.DiscoverButton)
             Assert.True(run.WaitFor(Function() run.Messages.Length > 0))
-            Assert.Equal("No Bluetooth devices found. Please open the Bluetooth screen in StockMate Liquor on your device and retry.", run.Messages(0))
+            Assert.StartsWith("Error : ", run.Messages(0))
+            Environment.SetEnvironmentVariable("STOCKMATE_BLUETOOTH", run.Folder & "/air")
+            run.Click(setup.DiscoverButton)
+            Assert.True(run.WaitFor(Function() run.Messages.Length > 1))
+            Assert.Equal("No Bluetooth devices found. Please open the Bluetooth screen in StockMate Liquor on your device and retry.", run.Messages(1))
             ' With a handheld there, Discover again finds it and Setup closes again.
             run.StartHandheld("HH7", "00112233AA07", 7)
             run.Click(setup.DiscoverButton)
