@@ -106,6 +106,7 @@ Public Class SetupTests
             run.Start("C", "12", "Main Bar", run.Home, "3")
             Dim setup As FTPSetup = OpenSetup(run)
             run.Click(setup.CloseButton)
+            Assert.True(run.WaitFor(Function() run.Read(Function() run.Form.Visible)))
             Assert.Empty(run.Messages)
             Assert.True(File.Exists(Path.Combine(run.Folder, "C:\Cellar\ftp_settings_backup.txt")))
             defhomedir = "C:\Stocks8"
