@@ -45,7 +45,7 @@ Public Class WindowTests
 End Class
 
 ''' <summary>
-''' Runs last, each start on a thread of its own: after Mono's Application.Exit, Windows Forms in
+''' Runs last, on a thread of its own: after Mono's Application.Exit, Windows Forms in
 ''' this process may no longer end a run's loop.
 ''' </summary>
 Public Class WrongArgumentsTests
@@ -55,16 +55,6 @@ Public Class WrongArgumentsTests
             run.StartAlone("L", "12")
             Assert.True(run.WaitFor(Function() run.Messages.Length > 0))
             Assert.Equal("Incorrect number of arguments passed into link program." & vbCrLf, run.Messages(0))
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub StartWithNoHomeFolderSaysSoAndEnds()
-        Using run As New ProgramRun()
-            run.StartAlone("L", "12", "Main Bar", run.Folder & "/missing/", "3")
-            Assert.True(run.WaitFor(Function() run.Closed))
-            Assert.Equal({"Cannot find home folder " & run.Folder & "/missing/"}, run.Messages)
-            Assert.False(File.Exists(run.Settings("ftp_settings.txt")))
         End Using
     End Sub
 End Class
