@@ -53,7 +53,7 @@ Friend NotInheritable Class ProgramRun
         Return thread
     End Function
 
-    ''' <summary>Starts the program on a thread of its own, for a start that never ends its loop (Mono's Application.Exit followed by a message box).</summary>
+    ''' <summary>Starts the program on a thread of its own, for a start that calls Application.Exit, after which Mono may no longer end a run's loop.</summary>
     Public Sub StartAlone(ParamArray args As String())
         alone = True
         Start(args)
