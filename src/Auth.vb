@@ -58,8 +58,8 @@ Module Auth
             'Copy the file
 
             If hh_num <> "" Then
-                Main_Renamed.update_status("***************************")
-                Main_Renamed.update_status("Authorising handheld " & hh_num)
+                Main.update_status("***************************")
+                Main.update_status("Authorising handheld " & hh_num)
                 ' A failed copy jumps to the error handler, so earlier copies stay in place while
                 ' the function returns False.
                 FileCopy(HomeDir & "\hhprogs\hh_auth" & hh_num & ".txt", HomeDir & "\hhprogs\hh_auth.txt")

@@ -26,7 +26,7 @@ Friend Class FTPSetup
         FTPPort.Text = FTP_Port
         FTPUsername.Text = FTP_Username
         FTPPassword.Text = FTP_Password
-        Main_Renamed.Hide()
+        Main.Hide()
 
         Me.BringToFront()
 
@@ -53,7 +53,7 @@ Friend Class FTPSetup
 
         btsettings.write()
 
-        Main_Renamed.loadBluetoothDevices()
+        Main.loadBluetoothDevices()
 
     End Sub
 
@@ -331,7 +331,7 @@ UpdateErr:
     ''' and either failure cancels the close.
     ''' </summary>
     Private Sub FTPSetup_FormClosing(sender As Object, e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
-        Main_Renamed.loadBluetoothDevices()
+        Main.loadBluetoothDevices()
 
         If BluetoothCheckBox.Checked <> True Then
             If Not FTPAddress_Validate() Then
@@ -342,7 +342,7 @@ UpdateErr:
             End If
         End If
 
-        Main_Renamed.autoLogin = True
+        Main.autoLogin = True
     End Sub
 
     ''' <summary>
@@ -360,7 +360,7 @@ UpdateErr:
         If BluetoothComboBox.Items.Count > 0 Then
             BluetoothComboBox.SelectedIndex = 0
         End If
-        Main_Renamed.loadBluetoothDevices()
+        Main.loadBluetoothDevices()
     End Sub
 
     ''' <summary>

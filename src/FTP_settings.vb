@@ -207,13 +207,13 @@ out:
                 If ftpResponse IsNot Nothing Then statusCode = ftpResponse.StatusCode
 
                 If statusCode = FtpStatusCode.NotLoggedIn Then
-                    Main_Renamed.update_status("Incorrect username or password")
+                    Main.update_status("Incorrect username or password")
                     message = "Login to " & FTP_Address & " incorrect username or password"
                     Call add_to_audit_trail(message)
                 End If
 
                 If statusCode = FtpStatusCode.Undefined Then
-                    Main_Renamed.update_status("The server address or port number is incorrect, or the FTP server is not running on the device.")
+                    Main.update_status("The server address or port number is incorrect, or the FTP server is not running on the device.")
                     message = "Login to " & FTP_Address & " failed"
                     Call add_to_audit_trail(message)
                 End If
@@ -267,7 +267,7 @@ out:
         Catch ex As Exception
             If flagErrors Then
                 Dim s As String = Convert.ToString(ex)
-                Main_Renamed.update_status("Failed to delete file " & filename)
+                Main.update_status("Failed to delete file " & filename)
                 Call add_to_audit_trail("Failed to delete file " & filename)
             End If
         End Try
@@ -279,7 +279,7 @@ out:
         Dim retval As Boolean = False
 
         ' This transfer goes over Bluetooth, not FTP.
-        Return Main_Renamed.BTSendFile(server_filename, local_filename)
+        Return Main.BTSendFile(server_filename, local_filename)
 
     End Function
 
@@ -309,7 +309,7 @@ out:
         End While
 
         If retval = False Then
-            Main_Renamed.update_status("Failed to send file " & server_filename)
+            Main.update_status("Failed to send file " & server_filename)
         End If
 
         Return retval
@@ -318,7 +318,7 @@ out:
 
     Function ftp_getfile(ByVal server_filename As String, ByVal local_filename As String) As Boolean
         Dim retval As Boolean = True
-        Return Main_Renamed.BTGetFile(server_filename, local_filename)
+        Return Main.BTGetFile(server_filename, local_filename)
     End Function
 
 
@@ -346,14 +346,14 @@ out:
                 retval = True
             Catch ex As Exception
                 If flagErrors Then
-                    Main_Renamed.update_status(ex.ToString)
+                    Main.update_status(ex.ToString)
                     Call add_to_audit_trail("Failed to create folder " & folder & " attempt " & attempt & " " & ex.ToString)
                 End If
                 attempt = attempt + 1
             End Try
         End While
         If retval = False And flagErrors = True Then
-            Main_Renamed.update_status("Failed to create folder " & folder)
+            Main.update_status("Failed to create folder " & folder)
         End If
 
 
@@ -406,7 +406,7 @@ out:
 
                 If flagErrors Then
                     Dim s As String = Convert.ToString(ex)
-                    Main_Renamed.update_status("Failed to delete folder " & foldername)
+                    Main.update_status("Failed to delete folder " & foldername)
                     Call add_to_audit_trail("Failed to delete folder " & foldername)
                 End If
                 retval = False

@@ -20,7 +20,7 @@ Friend NotInheritable Class ProgramRun
 
     Public ReadOnly Folder As String
     Public ReadOnly Home As String
-    Public Form As Main_Renamed
+    Public Form As Main
     Private ReadOnly dialogs As New List(Of String)
     Private ReadOnly answers As New Queue(Of Object)
     Private ReadOnly handhelds As New List(Of Process)
@@ -70,7 +70,7 @@ Friend NotInheritable Class ProgramRun
                      AddHandler timer.Tick, AddressOf AnswerDialogs
                      timer.Start()
                      Global.StockMateFileTransfer.My.MyProject.Forms.FTPSetup = Nothing
-                     Form = Global.StockMateFileTransfer.My.MyProject.Forms.Main_Renamed
+                     Form = Global.StockMateFileTransfer.My.MyProject.Forms.Main
                      AddHandler Form.Shown, Sub() shown.Set()
                      AddHandler Form.FormClosed, Sub() shown.Set()
                      Try

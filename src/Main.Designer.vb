@@ -1,5 +1,5 @@
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
-Partial Class Main_Renamed
+Partial Class Main
     Inherits System.Windows.Forms.Form
 
     'Form overrides dispose to clean up the component list.
@@ -42,7 +42,7 @@ Partial Class Main_Renamed
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Me.components = New System.ComponentModel.Container()
-        Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(Main_Renamed))
+        Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(Main))
         Me.ToolTip1 = New System.Windows.Forms.ToolTip(Me.components)
         Me.Picture1 = New System.Windows.Forms.PictureBox()
         Me.LoginButton = New System.Windows.Forms.Button()
@@ -323,7 +323,7 @@ Partial Class Main_Renamed
         Me.AuthoriseButton.Text = "Authorise"
         Me.AuthoriseButton.UseVisualStyleBackColor = False
         '
-        'Main_Renamed
+        'Main
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(8.0!, 16.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
@@ -355,7 +355,7 @@ Partial Class Main_Renamed
         Me.Margin = New System.Windows.Forms.Padding(4)
         Me.MaximizeBox = False
         Me.MinimizeBox = False
-        Me.Name = "Main_Renamed"
+        Me.Name = "Main"
         Me.RightToLeft = System.Windows.Forms.RightToLeft.No
         Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
         Me.Text = "StockMate File Transfer"

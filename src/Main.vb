@@ -9,7 +9,7 @@ Imports InTheHand.Net.Sockets
 Imports InTheHand.Net
 Imports System.Net.NetworkInformation
 
-Friend Class Main_Renamed
+Friend Class Main
 	Inherits System.Windows.Forms.Form
 
 	Dim FileIn As String
@@ -1718,7 +1718,7 @@ L1:
     ''' number of bars. The length check allows five elements, but L and C also read element 5. If
     ''' it is missing, control goes to the error handler.
     ''' </summary>
-    Private Sub Main_Renamed_Shown(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Shown
+    Private Sub Main_Shown(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Shown
         On Error GoTo L1
         Dim b_on As Boolean
         Dim i, num As Short
@@ -1915,7 +1915,7 @@ L1:
         Return False
     End Function
 
-    Private Sub Main_Renamed_Scroll(ByVal sender As Object, ByVal e As System.Windows.Forms.ScrollEventArgs) Handles Me.Scroll
+    Private Sub Main_Scroll(ByVal sender As Object, ByVal e As System.Windows.Forms.ScrollEventArgs) Handles Me.Scroll
     End Sub
 
     Private Sub Label1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
@@ -1949,7 +1949,7 @@ L1:
         End If
     End Sub
 
-    Private Sub Main_Renamed_Closing(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
+    Private Sub Main_Closing(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
         set_button_status()
     End Sub
 
@@ -1957,7 +1957,7 @@ L1:
     ''' Login is deferred through Timer1 (500 ms, one tick) so it runs after activation finishes.
     ''' Clearing autoLogin makes it run only once.
     ''' </summary>
-    Private Sub Main_Renamed_Activated(sender As Object, e As EventArgs) Handles Me.Activated
+    Private Sub Main_Activated(sender As Object, e As EventArgs) Handles Me.Activated
         If autoLogin Then
             autoLogin = False
             Timer1.Enabled = True
@@ -1972,7 +1972,7 @@ L1:
     ''' <summary>
     ''' Closing the client ends the Connector thread's blocking read.
     ''' </summary>
-    Private Sub Main_Renamed_FormClosing(sender As Object, e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
+    Private Sub Main_FormClosing(sender As Object, e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
         If Not IsNothing(btclient) Then
             btclient.Close()
             btclient.Dispose()
