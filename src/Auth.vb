@@ -38,8 +38,8 @@ Module Auth
                     If user_choice = "" Then
                         MsgBox("Authorise cancelled")
                         user_choice = "a"
-                    ElseIf Not (IsNumeric(user_choice)) Or Len(user_choice) > 2 Or Val(user_choice) < 1 Or Val(user_choice) > 50 Then
-                        MsgBox("You must input a whole number between 1 and " & 50)
+                    ElseIf Not (IsNumeric(user_choice)) Or Len(user_choice) > 2 Or Val(user_choice) < 1 Or Val(user_choice) > Z_Max_HH_Number Then
+                        MsgBox("You must input a whole number between 1 and " & Z_Max_HH_Number)
                         user_choice = ""
                     Else
                         dum_unit = HomeDir & "\hhprogs\" & hh_prefix & "_auth" & user_choice & ".txt"
@@ -99,7 +99,7 @@ err_copy_hhauth_file:
         duplicates = ""
 
         ' For units 2, 5 and 9 this gives num_text "2, 5, 9", first_num 2 and max_num 9.
-        For unit_num = 1 To 50
+        For unit_num = 1 To Z_Max_HH_Number
 
             dum_unit = HomeDir & "\hhprogs\" & hh_prefix & "_auth" & unit_num & ".txt"
 

@@ -331,7 +331,7 @@ out:
         Dim server_url As String = "FTP://" & FTP_Address & ":" & FTP_Port & folder
         Dim attempt As Integer = 1
         ' Up to three tries. Each failed try is reported separately when flagErrors is set.
-        While attempt <= 3 And retval = False
+        While attempt <= retries And retval = False
             Try
 
                 reqFTP = CType(WebRequest.Create(server_url), FtpWebRequest)

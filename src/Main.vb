@@ -76,7 +76,7 @@ Friend Class Main
 		Dim Shift As Short = eventArgs.KeyData \ &H10000
 
 		If tidying Then
-			If KeyCode = 27 Then ' esc
+			If KeyCode = Keys.Escape Then
                 canceltidy = True
             End If
         End If
@@ -520,7 +520,7 @@ L4:
 
         If connectorCheck() = False Then Exit Function
 
-        ' At most two attempts. A 10053 socket error (connection aborted) stops retrying, and any
+        ' At most two attempts. A connection-aborted socket error stops retrying, and any
         ' other socket error counts as one attempt. An exception with no inner SocketException
         ' reconnects through Login, which replaces btclient and btep, and counts as one attempt.
         While attempt < 3
@@ -573,7 +573,7 @@ L4:
             Catch ex As Exception
                 If ex.InnerException IsNot Nothing AndAlso ex.InnerException.GetType = GetType(SocketException) Then
                     Dim soex As SocketException = CType(ex.InnerException, SocketException)
-                    If soex.ErrorCode = 10053 Then
+                    If soex.ErrorCode = SocketError.ConnectionAborted Then
                         attempt = 3
                         update_status("Connection lost")
                     Else
@@ -1073,7 +1073,7 @@ L1:
                 FileOut = outpath & PC_Q_Files(i)
                 If file_exists(FileOut) Then
                     If i <> 31 Then f2 = -1
-                    If i <= 30 Then
+                    If i <= Z_Max_Bars Then
                         f3 = -1
                         If doing_food Then
                             msg = msg + "Count" + vbCr
@@ -1095,10 +1095,9 @@ L1:
             End If
         Next
         msg = msg + vbCr + vbCr
-        ok = 1
-        ' With OkCancel, MsgBox returns 1 for OK.
+        ok = MsgBoxResult.Ok
         If (f1 And f2) Then ok = MsgBox(msg + "Do you want to continue?", MsgBoxStyle.OkCancel, "Retrieve Count" & " - StockMate " + hh_num)
-        If ok = 1 Then
+        If ok = MsgBoxResult.Ok Then
             'AN: Proceed to overwrite the file
             check_count_files = -1
         End If
@@ -1170,7 +1169,7 @@ L4:
         On Error GoTo L1
         Dim i As Short
         update_status("Removing old files ...")
-        For i = 0 To 30
+        For i = 0 To Z_Max_Bars
             Call Kill(HomeDir + "\hhcomms\" + outletdir_PC + PC_Q_Files(i))
         Next i
         Call Kill(HomeDir + "\hhcomms\" + outletdir_PC + PC_Q_Files(32))
@@ -1319,7 +1318,7 @@ L2:
             DownloadFiles(2) = "hhnum" & hh_num
             DownloadFiles(3) = "stockmatef.apk"
         Else
-            For i = 0 To 30
+            For i = 0 To Z_Max_Bars
                 ' Slot 0 is used only when there is more than one bar.
                 If i > numberOfBars Or (numberOfBars = 1 And i = 0) Then
                     HH_P_Files(i) = ""

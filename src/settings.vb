@@ -32,13 +32,13 @@ Module settings
 
                 ' Only a path that differs from the default is announced to the user.
                 If homedir_network <> defhomedir Then
-                    MsgBox("Network path set to  " & Chr(13) & Chr(13) & homedir_network, MsgBoxStyle.Information, productname)
+                    MsgBox("Network path set to  " & vbCr & vbCr & homedir_network, MsgBoxStyle.Information, productname)
                 End If
 
                 HomeDir = homedir_network
 
             Else
-                MsgBox("Network path not found  " & Chr(13) & Chr(13) & homedir_network & Chr(13) & Chr(13) & "defaulting to " & defhomedir, MsgBoxStyle.Exclamation, productname)
+                MsgBox("Network path not found  " & vbCr & vbCr & homedir_network & vbCr & vbCr & "defaulting to " & defhomedir, MsgBoxStyle.Exclamation, productname)
                 HomeDir = defhomedir
 
 
