@@ -135,25 +135,25 @@ Friend Class Main
     End Sub
 
     ''' <summary>
-    ''' Error 5 is treated as a failed connection. Resume L0 clears the error and always restores
-    ''' the cursor.
+    ''' Error 5 is treated as a failed connection. Resume exit_ clears the error and always
+    ''' restores the cursor.
     ''' </summary>
     Private Sub LoginButton_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles LoginButton.Click
         'Attempts to connect to app
-        On Error GoTo L1
+        On Error GoTo err_
         wait_cursor(True)
         Login()
-L0:
+exit_:
         wait_cursor(False)
         Exit Sub
-L1:
+err_:
         If Err.Number = 5 Then
             update_status("Cannot connect to server. Check your network connection and server address.")
             FTP_Connected = False
         Else
             MsgBox(Err.Description)
         End If
-        Resume L0
+        Resume exit_
         Resume Next
     End Sub
 
@@ -174,7 +174,7 @@ L1:
     ''' </summary>
     Private Sub TidyButton_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles TidyButton.Click
         Dim list(2000) As String
-        On Error GoTo L4
+        On Error GoTo err_
         Dim msg As String
 
         msg = "This removes ALL client data from StockMate (Live and Backups)" + vbCr + vbCr +
@@ -200,16 +200,16 @@ L1:
                 End If
             End If
         End If
-L3:
+exit_:
         OutletLabel.Visible = False
         OutProgress.Visible = False
         System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
         tidying = False
         OutProgress.Text = ""
         Exit Sub
-L4:
+err_:
         MsgBox(Err.Description)
-        Resume L3
+        Resume exit_
         Resume Next
 
     End Sub
@@ -219,7 +219,7 @@ L4:
     ''' set_product_files(1) restores the name tables for the starting mode.
     ''' </summary>
     Private Sub DownloadButton_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles DownloadButton.Click
-        On Error GoTo L2
+        On Error GoTo err_
         Dim msg As String
         'Copies program to handheld
 
@@ -256,14 +256,14 @@ L4:
         Else
             Exit Sub
         End If
-L0:
+exit_:
         Exit Sub
-L2:
+err_:
         If Err.Number = 53 Then
             Resume Next
         End If
         MsgBox(Err.Description)
-        Resume L0
+        Resume exit_
 
     End Sub
 
@@ -272,7 +272,7 @@ L2:
     ''' send. A failed step stops the rest.
     ''' </summary>
     Private Sub SendButton_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles SendButton.Click
-        On Error GoTo L1
+        On Error GoTo err_
         Dim msg As String
         'Sends all product files to handheld
         msg = "This will overwrite the product files " + _
@@ -299,22 +299,22 @@ L2:
                 End If
             End If
         End If
-L0:
+exit_:
         wait_cursor(False)
         Exit Sub
-L1:
+err_:
         If Err.Number = 53 Then
             Resume Next
         End If
         MsgBox(Err.Description)
-        Resume L0
+        Resume exit_
     End Sub
     ''' <summary>
     ''' The handheld number is needed first because the PC-side count names include it, e.g.
     ''' hh7_count1.txt.
     ''' </summary>
     Private Sub RetrieveButton_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles RetrieveButton.Click
-        On Error GoTo L1
+        On Error GoTo err_
         Dim header As Boolean = True
         Dim connected As Boolean
         'Gets count files from handheld and puts them in "hhcomms" directory.
@@ -330,15 +330,15 @@ L1:
             add_to_audit_trail("Invalid StockMate, couldn't get handheld number")
             update_status("Couldn't get handheld number from device. Please try again.")
         End If
-L0:
+exit_:
         Call wait_cursor(False)
         Exit Sub
-L1:
+err_:
         If Err.Number = 53 Then
             Resume Next
         End If
         MsgBox(Err.Description)
-        Resume L0
+        Resume exit_
     End Sub
     ''' <summary>
     ''' A missing local file is skipped and counts as success; only a failed ftp_sendfile returns
@@ -356,7 +356,7 @@ L1:
         Return yes
     End Function
     Private Sub send_files()
-        On Error GoTo L4
+        On Error GoTo err_
         Dim visible As Boolean = False
         Dim i, stat_ok As Short
 
@@ -383,7 +383,6 @@ L1:
         '** Send message back
         BTSendMessage("SENDPRODUCTS " & OutletID)
 
-L2:
         update_status("Sending ... ")
         inpath = HomeDir & "\hhcomms\" & outletdir_PC
 
@@ -490,12 +489,12 @@ L2:
             add_to_audit_trail("Send products failed")
         End If
 
-L3:
+exit_:
         wait_cursor(False)
         Exit Sub
-L4:
+err_:
         MsgBox(Err.Description)
-        Resume L3
+        Resume exit_
         Resume Next
 
     End Sub
@@ -734,7 +733,7 @@ L4:
     ''' RETRIEVECOUNT. Clearing first means filescopied counts only files fetched in this run.
     ''' </summary>
     Private Sub retrieve_files()
-        On Error GoTo L4
+        On Error GoTo err_
         Dim count_check As Short
         Dim data_check As Short
         Dim q_window As Short
@@ -836,12 +835,12 @@ L4:
             update_status("**** NO FILES RETRIEVED FROM STOCKMATE")
             add_to_audit_trail("No files retrieved")
         End If
-L3:
+exit_:
         wait_cursor(False)
         Exit Sub
-L4:
+err_:
         MsgBox(Err.Description)
-        Resume L3
+        Resume exit_
         Resume Next
     End Sub
     ''' <summary>
@@ -850,7 +849,7 @@ L4:
     ''' HomeDir\out12\hhcomms\.
     ''' </summary>
     Private Function copy_files_to_outlet() As Short
-        On Error GoTo L1
+        On Error GoTo err_
         Dim i As Short
 
         copy_files_to_outlet = 0
@@ -867,31 +866,31 @@ L4:
             End If
         Next
         copy_files_to_outlet = True
-L0:
+exit_:
         Exit Function
-L1:
+err_:
         If Err.Number = 53 Then
             Resume Next
         End If
         MsgBox(Err.Description)
-        Resume L0
+        Resume exit_
     End Function
 
     Private Sub download_programs()
         'copies programs to handheld
-        On Error GoTo L4
+        On Error GoTo err_
 
         wait_cursor(True)
 
         Dim i_disconnected As Boolean = False
 
         copy_programs()
-L3:
+exit_:
         wait_cursor(False)
         Exit Sub
-L4:
+err_:
         MsgBox(Err.Description)
-        Resume L3
+        Resume exit_
         Resume Next
     End Sub
 
@@ -901,7 +900,7 @@ L4:
     ''' </summary>
     Private Sub download_auths(ByVal hh_num As Integer)
         'copies authorisation files to handheld
-        On Error GoTo L4
+        On Error GoTo err_
 
         wait_cursor(True)
 
@@ -913,26 +912,26 @@ L4:
         copy_auths()
         doing_food = Not doing_food
         set_product_files(hh_num)
-L3:
+exit_:
         wait_cursor(False)
         Exit Sub
-L4:
+err_:
         MsgBox(Err.Description)
-        Resume L3
+        Resume exit_
         Resume Next
     End Sub
 
     Private Sub delete_HH_auths()
         Dim limit As Integer = 3
 
-        On Error GoTo L2
+        On Error GoTo err_
         Dim i As Boolean = True
 
-L3:
+exit_:
         Exit Sub
-L2:
+err_:
         MsgBox(Err.Description)
-        Resume L3
+        Resume exit_
         Resume Next
     End Sub
     ''' <summary>
@@ -941,7 +940,7 @@ L2:
     ''' </summary>
     Private Sub copy_programs()
         'sends new APK to handheld
-        On Error GoTo L1
+        On Error GoTo err_
         Dim i, okay As Short
         okay = 0
         inpath = HomeDir + "\hhprogs\"
@@ -983,16 +982,16 @@ L2:
             MsgBox("Not all files were sent to StockMate", MsgBoxStyle.Exclamation, "Send App")
             add_to_audit_trail("Send App failed")
         End If
-L0:
+exit_:
         Exit Sub
-L1:
+err_:
         MsgBox(Err.Description)
-        Resume L0
+        Resume exit_
         Resume Next
     End Sub
 
     Private Sub copy_auths()
-        On Error GoTo L1
+        On Error GoTo err_
         Dim i, okay As Short
         okay = 0
         inpath = HomeDir + "\hhprogs\"
@@ -1030,11 +1029,11 @@ L1:
             MsgBox("Not all files were sent to StockMate", MsgBoxStyle.Exclamation, "Authorisation")
             add_to_audit_trail("Authorisation failed")
         End If
-L0:
+exit_:
         Exit Sub
-L1:
+err_:
         MsgBox(Err.Description)
-        Resume L0
+        Resume exit_
         Resume Next
     End Sub
 
@@ -1046,7 +1045,7 @@ L1:
     Private Function check_count_files(ByRef outpath As String) As Short
         'this routine prompts if an existing count file is going to be overwritten
 
-        On Error GoTo L1
+        On Error GoTo err_
         Dim f1, f2, f3 As Short
         Dim i As Short
         Dim msg As String
@@ -1103,14 +1102,14 @@ L1:
         End If
 
 
-L0:
+exit_:
         FileClose()
         Exit Function
-L1:
+err_:
         If Err.Number = 53 Then
 
         End If
-        Resume L0
+        Resume exit_
     End Function
     ''' <summary>
     ''' Returns 0 when no HHNUM reply arrives within 5 s, because hh_num is reset first, and callers
@@ -1119,7 +1118,7 @@ L1:
     ''' </summary>
     Private Function get_hh_num() As Short
         'get the handheld number
-        On Error GoTo L4
+        On Error GoTo err_
 
         get_hh_num = 0
         hh_num = 0
@@ -1135,14 +1134,13 @@ L1:
             BTWait(5)
         End If
 
-L2:
         get_hh_num = hh_num
         Exit Function
-L3:
+exit_:
         Exit Function
-L4:
+err_:
         MsgBox(Err.Description)
-        Resume L3
+        Resume exit_
         Resume Next
     End Function
 
@@ -1166,7 +1164,7 @@ L4:
     ''' change and money names are the mode's own, from set_product_files.
     ''' </summary>
     Private Sub delete_pc_quantities()
-        On Error GoTo L1
+        On Error GoTo err_
         Dim i As Short
         update_status("Removing old files ...")
         For i = 0 To Z_Max_Bars
@@ -1175,14 +1173,14 @@ L4:
         Call Kill(HomeDir + "\hhcomms\" + outletdir_PC + PC_Q_Files(32))
         Call Kill(HomeDir + "\hhcomms\" + outletdir_PC + PC_Q_Files(33))
         Call Kill(HomeDir + "\hhcomms\" + outletdir_PC + PC_Q_Files(34))
-L0:
+exit_:
         Exit Sub
-L1:
+err_:
         If Err.Number = 53 Then
             Resume Next
         End If
         MsgBox(Err.Description)
-        Resume L0
+        Resume exit_
     End Sub
 
     ''' <summary>
@@ -1191,7 +1189,7 @@ L1:
     ''' </summary>
     Private Function check_flag_file() As Short
         'this function checks if files have been retrieved 
-        On Error GoTo L4
+        On Error GoTo err_
         Dim dataout_disconnected As Boolean = False
         Dim msg As String
 
@@ -1211,45 +1209,45 @@ L1:
                 check_flag_file = -1
             End If
         Else
-            GoTo L3
+            GoTo exit_
         End If
 
 
-L3:
+exit_:
         Exit Function
-L4:
+err_:
         MsgBox(Err.Description)
-        Resume L3
+        Resume exit_
         Resume Next
     End Function
 
     Private Function check_files_sent() As Boolean
-        On Error GoTo L5
+        On Error GoTo err_
 
         Dim dataout_disconnected As Boolean = False
 
         Return True
-L4:
+exit_:
         Exit Function
-L5:
+err_:
         MsgBox(Err.Description)
-        Resume L4
+        Resume exit_
         Resume Next
     End Function
 
     Private Function delete_flag_file() As Short
         'delete the flag file on the handheld
-        On Error GoTo L4
+        On Error GoTo err_
         Dim dataout_disconnected As Boolean = False
 
         BTSendMessage("DELETEFLAGFILE " & OutletID)
 
         delete_flag_file = True
-L3:
+exit_:
         Exit Function
-L4:
+err_:
         MsgBox(Err.Description)
-        Resume L3
+        Resume exit_
         Resume Next
     End Function
 
@@ -1265,7 +1263,7 @@ L4:
             testfile = HomeDir + "\hhcomms\" + outletdir_PC + "hh_products1.txt"
         End If
 
-        On Error GoTo L2
+        On Error GoTo err_
         check_file_dates = True
         Dim d As Date
         If file_exists(testfile) Then
@@ -1278,11 +1276,11 @@ L4:
                 End If
             End If
         End If
-L0:
+exit_:
         Exit Function
-L2:
+err_:
         MsgBox(Err.Description)
-        Resume L0
+        Resume exit_
         Resume Next
     End Function
 
@@ -1296,7 +1294,7 @@ L2:
     ''' </summary>
     Private Sub set_product_files(ByRef hh_num As Short)
         'sets the names of the product files
-        On Error GoTo L1
+        On Error GoTo err_
         Dim i As Short
         ' Food uses count slot 1 only. Other slots keep whatever they held before.
         If doing_food Then
@@ -1350,11 +1348,11 @@ L2:
             DownloadFiles(2) = "hhnum" & hh_num
             DownloadFiles(3) = "stockmate.apk"
         End If
-L0:
+exit_:
         Exit Sub
-L1:
+err_:
         MsgBox(Err.Description)
-        Resume L0
+        Resume exit_
         Resume Next
     End Sub
 
@@ -1667,7 +1665,7 @@ L1:
 
         constr = "Provider=Microsoft.Jet.OLEDB.4.0;" + "Data Source=" + defhomedir + ";" + "Extended Properties=""text;HDR=No;FMT=Delimited"";"
 
-        On Error GoTo L1
+        On Error GoTo err_
 
         If Not file_exists(defhomedir + "\" + tablename) OrElse My.Computer.FileSystem.GetFileInfo(defhomedir + "\" & tablename).Length = 0 Then
             Dim d As System.IO.StreamWriter = My.Computer.FileSystem.OpenTextFileWriter(defhomedir + "\" & tablename, True, System.Text.Encoding.ASCII)
@@ -1680,15 +1678,15 @@ L1:
             da.Fill(servers)
         End Using
 
-L0:
+exit_:
         Return servers
-L1:
+err_:
         If Err.Number = 5 Then
             MsgBox("No servers have been set up")
-            Resume L0
+            Resume exit_
         End If
         MsgBox(Err.Description)
-        Resume L0
+        Resume exit_
 
 
     End Function
@@ -1718,7 +1716,7 @@ L1:
     ''' it is missing, control goes to the error handler.
     ''' </summary>
     Private Sub Main_Shown(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Shown
-        On Error GoTo L1
+        On Error GoTo err_
         Dim b_on As Boolean
         Dim i, num As Short
         Dim com_line As String
@@ -1832,11 +1830,11 @@ L1:
         End If
 
 
-L0:
+exit_:
         Exit Sub
-L1:
+err_:
         MsgBox(Err.Description)
-        Resume L0
+        Resume exit_
         Resume Next
     End Sub
 
