@@ -253,7 +253,6 @@ UpdateErr:
             Exit Sub
         End If
         PairingComboBox.Items.Clear()
-        Dim existingBT As Boolean = False
         'Show nearby devices
         If Me.discoveredDevices.Length = 0 Then
             'failed to find any device through scanning
@@ -273,7 +272,6 @@ UpdateErr:
             For Each cb_item As String In PairingComboBox.Items
                 If cb_item = BTDeviceName Then
                     PairingComboBox.SelectedItem = cb_item
-                    existingBT = True
                 End If
             Next
         End If

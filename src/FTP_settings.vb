@@ -259,14 +259,11 @@ out:
 
 
             response = CType(reqFTP.GetResponse(), FtpWebResponse)
-            Dim statusdesc As String = response.StatusDescription
-            Dim statuscode As String = Convert.ToString(response.StatusCode)
             response.Close()
             retval = True
 
         Catch ex As Exception
             If flagErrors Then
-                Dim s As String = Convert.ToString(ex)
                 Main.update_status("Failed to delete file " & filename)
                 Call add_to_audit_trail("Failed to delete file " & filename)
             End If
@@ -276,7 +273,6 @@ out:
     End Function
 
     Function ftp_sendfile(ByVal server_filename As String, ByVal local_filename As String) As Boolean
-        Dim retval As Boolean = False
 
         ' This transfer goes over Bluetooth, not FTP.
         Return Main.BTSendFile(server_filename, local_filename)
@@ -284,7 +280,6 @@ out:
     End Function
 
     Function ftp_sendfile_binary(ByVal server_filename As String, ByVal local_filename As String) As Boolean
-        Dim server_url As String
         Dim retval As Boolean = False
 
         Dim attempt As Integer = 1
@@ -295,12 +290,10 @@ out:
                 client.Credentials = New NetworkCredential(FTP_Username, FTP_Password)
 
 
-                server_url = "FTP://" & FTP_Address & ":" & FTP_Port & server_filename
                 Try
                     client.UploadFile("FTP://" & FTP_Address & ":" & FTP_Port & server_filename, local_filename)
                     retval = True
                 Catch ex As Exception
-                    Dim s As String = Convert.ToString(ex)
                     Dim message As String = "Send failed " & server_filename & " attempt " & attempt & " " & ex.ToString
                     Call add_to_audit_trail(message)
                     attempt = attempt + 1
@@ -317,7 +310,6 @@ out:
     End Function
 
     Function ftp_getfile(ByVal server_filename As String, ByVal local_filename As String) As Boolean
-        Dim retval As Boolean = True
         Return Main.BTGetFile(server_filename, local_filename)
     End Function
 
@@ -340,8 +332,6 @@ out:
                 reqFTP.Credentials = New NetworkCredential(FTP_Username, FTP_Password)
                 response = CType(reqFTP.GetResponse(), FtpWebResponse)
 
-                Dim statusdesc As String = response.StatusDescription
-                Dim statuscode As String = Convert.ToString(response.StatusCode)
                 response.Close()
                 retval = True
             Catch ex As Exception
@@ -385,7 +375,6 @@ out:
                 End If
             Next
 
-            Dim retry As Boolean = False
             Dim reqFTP As FtpWebRequest = Nothing
             Dim response As FtpWebResponse = Nothing
 
@@ -397,15 +386,12 @@ out:
                 reqFTP.Method = WebRequestMethods.Ftp.RemoveDirectory
                 reqFTP.Credentials = New NetworkCredential(FTP_Username, FTP_Password)
                 response = CType(reqFTP.GetResponse(), FtpWebResponse)
-                Dim statusdesc As String = response.StatusDescription
-                Dim statuscode As String = Convert.ToString(response.StatusCode)
                 response.Close()
 
                 retval = True
             Catch ex As Exception
 
                 If flagErrors Then
-                    Dim s As String = Convert.ToString(ex)
                     Main.update_status("Failed to delete folder " & foldername)
                     Call add_to_audit_trail("Failed to delete folder " & foldername)
                 End If

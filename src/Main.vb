@@ -68,12 +68,10 @@ Friend Class Main
     End Class
 
     ''' <summary>
-    ''' KeyPreview on the form lets Escape reach this handler whichever control has focus. Shift
-    ''' holds the modifier bits: KeyData \ &amp;H10000 gives 1 for Shift, 2 for Ctrl and 4 for Alt.
+    ''' KeyPreview on the form lets Escape reach this handler whichever control has focus.
     ''' </summary>
     Private Sub Main_KeyDown(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
 		Dim KeyCode As Short = eventArgs.KeyCode
-		Dim Shift As Short = eventArgs.KeyData \ &H10000
 
 		If tidying Then
 			If KeyCode = Keys.Escape Then
@@ -108,7 +106,6 @@ Friend Class Main
                 End If
             End If
 
-            Dim tidy_exists As Boolean = False
 
             RetrieveButton.Enabled = True
             TidyButton.Enabled = True
@@ -173,7 +170,6 @@ err_:
     ''' again. The wait can last up to 500 s.
     ''' </summary>
     Private Sub TidyButton_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles TidyButton.Click
-        Dim list(2000) As String
         On Error GoTo err_
         Dim msg As String
 
@@ -226,7 +222,6 @@ err_:
         msg = "This copies the StockMate App to your Android device." + vbCr + vbCr + "Do you want to continue?"
         If MsgBox(msg, MsgBoxStyle.Question + MsgBoxStyle.YesNo, "Send App") = MsgBoxResult.Yes Then
 
-            Dim skipini As Boolean = True
 
             If connectorCheck() Then
                 BTSendMessage("SENDAPP")
@@ -315,8 +310,6 @@ err_:
     ''' </summary>
     Private Sub RetrieveButton_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles RetrieveButton.Click
         On Error GoTo err_
-        Dim header As Boolean = True
-        Dim connected As Boolean
         'Gets count files from handheld and puts them in "hhcomms" directory.
         'The Android program then copies them to the "transfer" folder
 
@@ -357,7 +350,6 @@ err_:
     End Function
     Private Sub send_files()
         On Error GoTo err_
-        Dim visible As Boolean = False
         Dim i, stat_ok As Short
 
         wait_cursor(True)
@@ -366,7 +358,6 @@ err_:
         System.Windows.Forms.Application.DoEvents()
         System.Threading.Thread.Sleep(2000)
 
-        Dim Yes As Boolean = False
 
         'Remove old data on handheld
         tidydone = False
@@ -508,8 +499,6 @@ err_:
     Public Function BTSendMessage(ByVal msg As String)
         Dim attempt As Integer = 1
         Dim networkStream As NetworkStream
-        Dim disconnected As Boolean = True
-        Dim result
         Dim msgbytes As Byte()
         Dim checksum As Adler32
 
@@ -596,8 +585,6 @@ err_:
     Public Function BTSendFile(ByVal server_filename As String, ByVal local_filename As String) As Boolean
         Dim attempt As Integer = 1
         Dim networkStream As NetworkStream
-        Dim disconnected As Boolean = True
-        Dim result
         Dim msgbytes As Byte()
         Dim checksum As Adler32
 
@@ -708,15 +695,12 @@ err_:
     Private Function retrieve_file(ByVal infile As String, ByVal outfile As String, ByVal dir_list As String()) As Boolean
         'Gets a count file. The file name is based on the count dir and the count number
         Dim yes As Boolean
-        Dim tn, tm As Date
+        Dim tm As Date
         tm = Now
 
         yes = True
-        Dim f As String
         FileIn = home_path_AN + "/" + outletdir_AN + "/" + infile
         FileOut = outpath + outletdir_PC + outfile
-        Dim androidRetrieve As Boolean = False
-        Dim ok As Boolean
         If debugging Then update_status(infile)
 
         ftp_getfile(FileIn, FileOut)
@@ -757,7 +741,6 @@ err_:
         'Clear all PC count files
         Call delete_pc_quantities()
 
-        Dim notExists As Boolean = False
 
         'AN: Send message to Android to do the ftp of the count file to FTP Server
 
@@ -858,7 +841,6 @@ err_:
             MkDir(HomeDir & "\out" & OutletID & "\hhcomms")
         End If
         'AN: get count file for this PC only
-        Dim Yes As Boolean = True
         For i = 0 To 34
             If PC_Q_Files(i) <> "" Then
 
@@ -882,7 +864,6 @@ err_:
 
         wait_cursor(True)
 
-        Dim i_disconnected As Boolean = False
 
         copy_programs()
 exit_:
@@ -904,7 +885,6 @@ err_:
 
         wait_cursor(True)
 
-        Dim i_disconnected As Boolean = False
 
         copy_auths()
         doing_food = Not doing_food
@@ -922,10 +902,8 @@ err_:
     End Sub
 
     Private Sub delete_HH_auths()
-        Dim limit As Integer = 3
 
         On Error GoTo err_
-        Dim i As Boolean = True
 
 exit_:
         Exit Sub
@@ -1051,7 +1029,6 @@ err_:
         Dim msg As String
         Dim ok As Short
 
-        Dim files_exist As Short
 
         check_count_files = 0
         ' FileClose with no arguments closes every file opened through VB file numbers.
@@ -1123,7 +1100,6 @@ err_:
         get_hh_num = 0
         hh_num = 0
 
-        Dim aborted As Boolean = False
 
         'get the HHNum from Android, store in global variable which we read back here
 
@@ -1190,7 +1166,6 @@ err_:
     Private Function check_flag_file() As Short
         'this function checks if files have been retrieved 
         On Error GoTo err_
-        Dim dataout_disconnected As Boolean = False
         Dim msg As String
 
         If connectorCheck() Then
@@ -1224,7 +1199,6 @@ err_:
     Private Function check_files_sent() As Boolean
         On Error GoTo err_
 
-        Dim dataout_disconnected As Boolean = False
 
         Return True
 exit_:
@@ -1238,7 +1212,6 @@ err_:
     Private Function delete_flag_file() As Short
         'delete the flag file on the handheld
         On Error GoTo err_
-        Dim dataout_disconnected As Boolean = False
 
         BTSendMessage("DELETEFLAGFILE " & OutletID)
 
@@ -1358,7 +1331,6 @@ err_:
 
     Private Function Android_Outlet_File_Exists(ByRef path_name As String, ByRef file_name As String) As Boolean
         Dim outlets() As String
-        Dim correct_outlet As Boolean
         outlets = ftp_dir(path_name, True)
 
         If outlets Is Nothing Then
@@ -1381,7 +1353,6 @@ err_:
     ''' </summary>
     Private Function Android_Outlet_Folder_Exists(ByRef folder_name As String) As Boolean
         Dim outlets() As String
-        Dim correct_outlet As Boolean
         outlets = ftp_dir(folder_name, True)
 
         If outlets Is Nothing Then
@@ -1418,11 +1389,7 @@ err_:
         Call StatusText.Clear()
         Call System.Windows.Forms.Application.DoEvents()
 
-        Dim ping = False
         Dim status As String
-        Dim connected As Boolean
-        Dim dirs() As String
-        Dim attempt As Boolean
 
         Try
             If Not IsNothing(btclient) Then
@@ -1476,7 +1443,7 @@ err_:
                 logged_in = True
             End If
 
-            Dim result = get_hh_num()
+            get_hh_num()
 
             stat = "BT connection to " & BTDeviceName & " hhnum " & hh_num
             add_to_audit_trail(stat)
@@ -1717,16 +1684,6 @@ err_:
     ''' </summary>
     Private Sub Main_Shown(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Shown
         On Error GoTo err_
-        Dim b_on As Boolean
-        Dim i, num As Short
-        Dim com_line As String
-        Dim pc_num As String
-        Dim f As System.IO.TextReader
-        Dim filename As String
-        Dim path As String
-        Dim fname As String
-        Dim record As String
-        Dim i_disconnected As Boolean
 
 		Application.DoEvents()
 		System.Threading.Thread.Sleep(100)
@@ -1887,7 +1844,6 @@ err_:
         If Not success Then
             Exit Sub
         End If
-        Dim connected As Boolean = True
         If connectorCheck() Then
             BTSendMessage("AUTHORISE " + hh_num)
         Else
