@@ -234,7 +234,6 @@ UpdateErr:
         End If
     End Sub
 
-    'BTWorker: begin
     Private Sub BTWorker_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles BTWorker.DoWork
         ' Runs on a pool thread and must not touch controls. Results go through the two array
         ' fields, which RunWorkerCompleted reads on the UI thread.
@@ -276,7 +275,6 @@ UpdateErr:
             Next
         End If
     End Sub
-    'BTWorker: end
 
     Private Sub BluetoothCheckBox_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BluetoothCheckBox.CheckedChanged
 
