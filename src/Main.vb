@@ -1128,10 +1128,10 @@ err_:
     ''' </summary>
     Private Sub BTWait(ByVal time As Integer)
         time = time * 10
-        Dim locki = 0
-        Do While (bt_wait And (locki < time))
+        Dim polls = 0
+        Do While (bt_wait And (polls < time))
             System.Threading.Thread.Sleep(100)
-            locki += 1
+            polls += 1
         Loop
     End Sub
 
